@@ -124,7 +124,7 @@ Public Class FrmBrowser
     ''' downloaded, it is drawn on top. The result is returned as base64 PNG. If the download fails,
     ''' the plain code is used.
     ''' </summary>
-    Private Function GetQrCodeWithTax() As String
+    Protected Function GetQrCodeWithTax() As String
         Dim oWriter As BarcodeWriter = New BarcodeWriter()
         oWriter.Format = BarcodeFormat.QR_CODE
         Dim opt = oWriter.Options
@@ -533,7 +533,7 @@ Public Class FrmBrowser
                     oHTML.Append(">" & oRow.Item(4).ToString & "</td>")
                 End If
                 oHTML.AppendLine()
-                oHTML.Append("<td class=""number""") : If oRow.Item(5) = "" Then oHTML.Append("></td>") Else oHTML.Append(">" & HtmlText(oRow.Item(5).ToString) & "</td>")
+                oHTML.Append("<td class=""number""") : If oRow.Item(5) = 0 Then oHTML.Append("></td>") Else oHTML.Append(">" & HtmlText(oRow.Item(5).ToString) & "</td>")
             End If
             oHTML.AppendLine()
             ' Negative amounts and taxes are printed in red.
@@ -775,13 +775,14 @@ Public Class FrmBrowser
     Dim sGraphCode As String = ""
 
     ''' <summary>
-    ''' Fills the shared invoice fields and dtLines from the XML at sFileFrom. Returns -1 when
+    ''' Fills the shared invoice fields and dtLines from the XML text given, or else from the XML at
+    ''' sFileFrom. Returns -1 when
     ''' LabelName is missing, -2 for the two seller IDs below, and 1 otherwise. Other required nodes
     ''' that are missing throw instead of returning.
     ''' </summary>
-    Private Function Anaylyze4XML() As Int32
-        Dim oDoc As String, iStep As Int32 = 1
-        oDoc = My.Computer.FileSystem.ReadAllText(sFileFrom)
+    Protected Function Anaylyze4XML(Optional ByVal oDoc As String = "") As Int32
+        Dim iStep As Int32 = 1
+        If oDoc = "" Then oDoc = My.Computer.FileSystem.ReadAllText(sFileFrom)
         Dim oXMLDoc As New Xml.XmlDocument()
         ' With no resolver, the parser does not fetch DTDs or entities the document references.
         oXMLDoc.XmlResolver = Nothing
