@@ -410,7 +410,7 @@ Public Class Form1
                 .Dispose()
             End With
         ElseIf iKind = 3 Then '铁路电子客票
-            With FrmTicket
+            With FrmRailway
                 .Q_FileAddress = sFileName
                 .ShowDialog()
                 .Dispose()
