@@ -25,6 +25,10 @@ Public Class FrmRailway
     Dim imgStamp As Image
     Dim iWithQR As Int16 = 0
     Dim iWithSign As Int16 = 0
+    Dim sQR64 As String = ""
+    Dim sBuyer As String = "", station0 As String = "", sPhonics0 As String = "", station1 As String = "", sPhonics1 As String = ""
+    Dim sTrain As String = "", sTravelDate As String = "", sDepTime As String = "", sSeatLevel As String = "", sCarriage As String = ""
+    Dim sSeat As String = "", sFare As String = "", sTicketNo As String = "", sPassID As String = "", sPassenger As String = "", sBusiness As String = ""
 
     ''' <summary>
     ''' An extension of .ofd in any case goes to the OFD parser. Any other path is read as text.
@@ -59,12 +63,6 @@ Public Class FrmRailway
     Private Function Process4File() As Int16
 
         Dim iR As Int16 = 0
-        ' A positive result here means the page is already in the browser, so the method reports
-        ' success before the file is read or parsed.
-        If CompileHTML() > 0 Then
-            Return 1
-        End If
-
         ' The comparison ignores case, so ".OFD" takes this branch too.
         If sFileFrom.EndsWith(".ofd", StringComparison.OrdinalIgnoreCase) Then
             'OFD文件解析
@@ -97,8 +95,8 @@ Public Class FrmRailway
         End If
 
 
-        ' The page is built again after parsing so it can show the parsed fields. Returning 0 here
-        ' leaves iLoaded at 0.
+        ' The page is built after parsing so it shows the parsed fields. Returning 0 here leaves
+        ' iLoaded at 0.
         If CompileHTML() < 1 Then
             Return 0
         End If
@@ -107,8 +105,86 @@ Public Class FrmRailway
 
     End Function
 
+    ''' <summary>
+    ''' Fills the invoice fields and the ticket from sPage0. A missing ticket field leaves its value
+    ''' empty. Returns -1 when LabelName is missing, 0 for another kind of invoice, and 1 otherwise.
+    ''' </summary>
     Private Function Anaylyze4XML() As Integer
+        Dim xmlDoc1 As New XmlDocument()
+        xmlDoc1.InnerXml = sPage0
+        Dim sType As String = ""
+        Try
+            sType = xmlDoc1.SelectSingleNode("EInvoice/Header/InherentLabel/GeneralOrSpecialVAT").Item("LabelName").InnerText
+        Catch ex As Exception
+            MsgBox("不是规范的铁路电子客票，无法查看", MsgBoxStyle.Information)
+            Return -1
+        End Try
+        Dim sTicket As XmlNode = xmlDoc1.SelectSingleNode("EInvoice/EInvoiceData/SpecificInformation/RailwayE-Ticket")
+        If Not sType.Contains("铁路") Or sTicket Is Nothing Then
+            MsgBox("不是规范的铁路电子客票，无法查看", MsgBoxStyle.Information)
+            Return 0
+        End If
+        Dim mytag1 As XmlNode = xmlDoc1.SelectSingleNode("EInvoice/TaxSupervisionInfo")
+        sInvNo = GetText(mytag1, "InvoiceNumber")
+        sKPRQ = GetText(mytag1, "IssueTime")
+        If sKPRQ.Length > 10 Then sKPRQ = sKPRQ.Substring(0, 10)
+        ' The seal is the region's, by the two digits at positions 2-3 of the invoice number.
+        If sInvNo.Length > 3 Then sRegID = sInvNo.Substring(2, 2)
+        Dim mytag11 As XmlNode = xmlDoc1.SelectSingleNode("EInvoice/EInvoiceData/BuyerInformation")
+        sBuyer = GetText(mytag11, "BuyerName")
+        sTaxID = GetText(mytag11, "BuyerIdNum")
+        Dim mytag13 As XmlNode = xmlDoc1.SelectSingleNode("EInvoice/EInvoiceData/BasicInformation")
+        sAmt = GetText(mytag13, "TotalAmWithoutTax")
+        sTotTax = GetText(mytag13, "TotalTaxAm")
+        sTotal = GetText(mytag13, "TotalTax-includedAmount")
 
+        station0 = GetText(sTicket, "DepartureStation")
+        sPhonics0 = GetText(sTicket, "PhonicsOfDepartureStation")
+        station1 = GetText(sTicket, "DestinationStation")
+        sPhonics1 = GetText(sTicket, "PhonicsOfDestinationStation")
+        sTrain = GetText(sTicket, "TrainNumber")
+        sTravelDate = GetText(sTicket, "TravelDate")
+        sDepTime = GetText(sTicket, "DepartureTime")
+        sSeatLevel = GetText(sTicket, "SeatLevel")
+        sCarriage = GetText(sTicket, "Carriage")
+        sSeat = GetText(sTicket, "Seat")
+        sFare = GetText(sTicket, "Fare")
+        sTicketNo = GetText(sTicket, "ElectronicTicketNum")
+        sPassID = GetText(sTicket, "IDNumber")
+        sPassenger = GetText(sTicket, "Name")
+        sBusiness = GetText(sTicket, "TypeOfBusiness")
+
+        ' The QR text carries the invoice number, the amount without tax plus the tax, and the issue
+        ' date without dashes, for example "01,51,,<number>,87.00,20241108,,391B".
+        Dim fAmount As Double = 0
+        If IsNumeric(sAmt) Then fAmount = CDbl(sAmt)
+        If IsNumeric(sTotTax) Then fAmount += CDbl(sTotTax)
+        sGraphCode = "01,51,," & sInvNo & "," & Format(fAmount, "0.00") & "," & sKPRQ.Replace("-", "") & ",,391B"
+        Dim myWriter As New BarcodeWriter
+        myWriter.Format = BarcodeFormat.QR_CODE
+        myWriter.Options.Height = 140
+        myWriter.Options.Width = 140
+        myWriter.Options.Margin = 0
+        myWriter.Options.Hints.Add(EncodeHintType.CHARACTER_SET, "UTF-8")
+        Try
+            Dim mstream As New System.IO.MemoryStream()
+            myWriter.Write(sGraphCode).Save(mstream, System.Drawing.Imaging.ImageFormat.Png)
+            sQR64 = Convert.ToBase64String(mstream.GetBuffer())
+        Catch ex As Exception
+        End Try
+        Return 1
+    End Function
+
+    ''' <summary>
+    ''' The text of the child element, or "" when it is missing.
+    ''' </summary>
+    Private Function GetText(ByVal oNode As XmlNode, ByVal sName As String) As String
+        If oNode Is Nothing OrElse oNode.Item(sName) Is Nothing Then Return ""
+        Return oNode.Item(sName).InnerText
+    End Function
+
+    Private Function HtmlText(ByVal v As Object) As String
+        Return System.Net.WebUtility.HtmlEncode(Convert.ToString(v))
     End Function
 
     Private Function AnaylyzeFile4OFD() As Integer
@@ -127,7 +203,7 @@ Public Class FrmRailway
         If String.IsNullOrEmpty(sFileFrom) Then
             sb.Append("<html><head><title>电子发票（铁路电子客票）" & ModThis.sInvNo & "</title>")
         Else
-            sb.Append("<html><head><title>" & sFileFrom & "</title>")
+            sb.Append("<html><head><title>" & HtmlText(sFileFrom) & "</title>")
         End If
         sb.AppendLine()
 
@@ -242,8 +318,15 @@ Public Class FrmRailway
         '第一区块
         sb.AppendLine()
 
-        sb.Append("<img src=""C:\Users\user01\Stamps\44.png""" & " style=""position:absolute;top:8px;left:401;""" & " width=""178""" & " height=""119""" & ">")
-        sb.AppendLine()
+        ' The region's seal, as the other readers show it, from sPath4PNG.
+        Dim sPic As String = sPath4PNG & "\" & sRegID & ".png"
+        If My.Computer.FileSystem.FileExists(sPic) Then
+            Dim mstream As New System.IO.MemoryStream()
+            Dim bmap As New Bitmap(sPic)
+            bmap.Save(mstream, System.Drawing.Imaging.ImageFormat.Png)
+            sb.Append("<img src=""data:image/png;base64," & Convert.ToBase64String(mstream.GetBuffer) & """" & " style=""position:absolute;top:8px;left:401;""" & " width=""178""" & " height=""119""" & ">")
+            sb.AppendLine()
+        End If
 
 
         ' The -8px row margins cancel the 8px padding on each column, so column text lines up with
@@ -254,13 +337,13 @@ Public Class FrmRailway
         sb.Append("<div class=""t-col t-col-6""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">")
         sb.AppendLine()
 
-        sb.Append("<div data-v-0afb48da=""""" & "> 发票号码：" & "<span>24319166100000008588</span></div></div>")
+        sb.Append("<div data-v-0afb48da=""""" & "> 发票号码：" & "<span>" & HtmlText(sInvNo) & "</span></div></div>")
         sb.AppendLine()
 
         sb.Append("<div class=""t-col t-col-6""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">")
         sb.AppendLine()
 
-        sb.Append("<div style=""margin-right: 40px; text-align: right;""" & "> 开票日期：" & "<span>2024-11-08</span></div></div>")
+        sb.Append("<div style=""margin-right: 40px; text-align: right;""" & "> 开票日期：" & "<span>" & HtmlText(sKPRQ) & "</span></div></div>")
         sb.AppendLine()
         sb.Append("</div>")   '发票号码及开票日期结束
         sb.AppendLine()
@@ -272,16 +355,16 @@ Public Class FrmRailway
         sb.Append("<div class=""locationft__left""" & ">") '左地点
         sb.AppendLine()
 
-        sb.Append("<div class=""station""" & ">上海虹桥<span>站</span></div>")
+        sb.Append("<div class=""station""" & ">" & HtmlText(station0) & "<span>站</span></div>")
         sb.AppendLine()
 
-        sb.Append("<div data-v-0afb48da=""""" & ">Shanghaihongqiao</div></div>")
+        sb.Append("<div data-v-0afb48da=""""" & ">" & HtmlText(sPhonics0) & "</div></div>")
         sb.AppendLine()
 
         sb.Append("<div class=""locationft__center""" & ">") '箭头
         sb.AppendLine()
 
-        sb.Append("<p style=""padding-bottom: 16px; padding-left: 36px;""" & ">G7587</p>")
+        sb.Append("<p style=""padding-bottom: 16px; padding-left: 36px;""" & ">" & HtmlText(sTrain) & "</p>")
         sb.AppendLine()
 
         sb.Append("<p class=""arrow""" & "></p></div>")
@@ -290,10 +373,10 @@ Public Class FrmRailway
         sb.Append("<div class=""locationft__right""" & ">") '右地点
         sb.AppendLine()
 
-        sb.Append("<div class=""station""" & ">杭州东<span>站</span></div>")
+        sb.Append("<div class=""station""" & ">" & HtmlText(station1) & "<span>站</span></div>")
         sb.AppendLine()
 
-        sb.Append("<div>Hangzhoudong</div></div>")
+        sb.Append("<div>" & HtmlText(sPhonics1) & "</div></div>")
         sb.AppendLine()
 
         sb.Append("</div>") '地点行结束
@@ -303,16 +386,16 @@ Public Class FrmRailway
         sb.Append("<div class=""ml40 t-row t-row--start t-row--align-top""" & " style=""margin-left: -8px; margin-right: -8px;""" & ">") '信息行
         sb.AppendLine()
 
-        sb.Append("<div class=""infoh t-col t-col-3""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">2024年11月08日 </div>")
+        sb.Append("<div class=""infoh t-col t-col-3""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">" & HtmlText(sTravelDate) & " </div>")
         sb.AppendLine()
 
-        sb.Append("<div class=""infoh prew t-col t-col-3""" & " style=""padding-left: 8px; padding-right: 8px;""" & "><span>11:28开</span></div>")
+        sb.Append("<div class=""infoh prew t-col t-col-3""" & " style=""padding-left: 8px; padding-right: 8px;""" & "><span>" & HtmlText(sDepTime) & "开</span></div>")
         sb.AppendLine()
 
-        sb.Append("<div class=""infoh prew t-col t-col-3""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">05车08F号</div>")
+        sb.Append("<div class=""infoh prew t-col t-col-3""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">" & HtmlText(sCarriage) & "车" & HtmlText(sSeat) & "号</div>")
         sb.AppendLine()
 
-        sb.Append("<div class=""infoh prew t-col t-col-3""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">二等座</div></div>")
+        sb.Append("<div class=""infoh prew t-col t-col-3""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">" & HtmlText(sSeatLevel) & "</div></div>")
         sb.AppendLine()
 
         '第四区块
@@ -325,7 +408,7 @@ Public Class FrmRailway
         sb.Append("<div class=""t-row t-row--start t-row--align-top""" & " style=""margin-left: -8px; margin-right: -8px;""" & ">") '上部票价半行
         sb.AppendLine()
 
-        sb.Append("<div class=""infoh t-col t-col-4""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">票价：<span class=""price""" & ">￥87.00</span></div>")
+        sb.Append("<div class=""infoh t-col t-col-4""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">票价：<span class=""price""" & ">￥" & HtmlText(sFare) & "</span></div>")
         sb.AppendLine()
 
         sb.Append("<div class=""infoh prew t-col t-col-4""" & " style=""padding-left: 8px; padding-right: 8px;""" & "></div>")
@@ -355,10 +438,10 @@ Public Class FrmRailway
         sb.Append("<div class=""t-row t-row--start t-row--align-top""" & " style=""margin-left: -8px; margin-right: -8px;""" & ">") '底部身份证+姓名行
         sb.AppendLine()
 
-        sb.Append("<div class=""infoh t-col t-col-4""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">1101011990****0000</div>")
+        sb.Append("<div class=""infoh t-col t-col-4""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">" & HtmlText(sPassID) & "</div>")
         sb.AppendLine()
 
-        sb.Append("<div class=""infoh prew t-col t-col-4""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">张三</div>")
+        sb.Append("<div class=""infoh prew t-col t-col-4""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">" & HtmlText(sPassenger) & "</div>")
         sb.AppendLine()
 
         sb.Append("<div class=""infoh prew t-col t-col-4""" & " style=""padding-left: 8px; padding-right: 8px;""" & "></div>")
@@ -375,14 +458,14 @@ Public Class FrmRailway
         sb.Append("<div class=""t-col t-col-3""" & " style=""padding-left: 8px; padding-right: 8px; height: 216px;""" & ">") '二维码块
         sb.AppendLine()
 
-        sb.Append("<div class=""ewm""" & " title=""01,51, ,24319166100000008388,87.00,20241105, ,391B""" & ">") '二维码
+        sb.Append("<div class=""ewm""" & " title=""" & sGraphCode & """" & ">") '二维码
         sb.AppendLine()
 
         ' The canvas stays hidden, and the img below is what shows the code.
         sb.Append("<canvas width=""140""" & " height=""140""" & " style=""display: none;""" & "></canvas>") '二维码
         sb.AppendLine()
 
-        sb.Append("<img alt=""Scan me!""" & " src=""data:image/png;base64,iVB==""" & " style=""display: block;""" & "></div>") '二维码
+        sb.Append("<img alt=""Scan me!""" & " src=""data:image/png;base64," & sQR64 & """" & " style=""display: block;""" & "></div>") '二维码
         sb.AppendLine()
 
         sb.Append("</div>") '二维码块结束
@@ -397,10 +480,10 @@ Public Class FrmRailway
         sb.Append("<div class=""ml40 t-row t-row--start t-row--align-top""" & " style=""margin-left: -8px; margin-right: -8px;""" & ">") '体内二行
         sb.AppendLine()
 
-        sb.Append("<div class=""infoh t-col t-col-5""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">电子客票号：6610068086110695822822024</div>")
+        sb.Append("<div class=""infoh t-col t-col-5""" & " style=""padding-left: 8px; padding-right: 8px;""" & ">电子客票号：" & HtmlText(sTicketNo) & "</div>")
         sb.AppendLine()
 
-        sb.Append("<div class=""infoh red-text t-col t-col-2""" & " style=""padding-left: 8px; padding-right: 8px;""" & "><span>始发改签</span></div>")
+        sb.Append("<div class=""infoh red-text t-col t-col-2""" & " style=""padding-left: 8px; padding-right: 8px;""" & "><span>" & HtmlText(sBusiness) & "</span></div>")
         sb.AppendLine()
 
         sb.Append("<div class=""infoh t-col t-col-5""" & " style=""padding-left: 8px; padding-right: 8px;""" & "></div></div>")
@@ -420,10 +503,10 @@ Public Class FrmRailway
         sb.Append("<div class=""footerinfo""" & ">") '第一行信息行
         sb.AppendLine()
 
-        sb.Append("<span data-v-0afb48da=""""" & ">购买方名称：示例贸易公司</span>")
+        sb.Append("<span data-v-0afb48da=""""" & ">购买方名称：" & HtmlText(sBuyer) & "</span>")
         sb.AppendLine()
 
-        sb.Append("<span class=""rightinfo""" & ">统一社会信用代码：91000000000000000X</span></div>")
+        sb.Append("<span class=""rightinfo""" & ">统一社会信用代码：" & HtmlText(sTaxID) & "</span></div>")
         sb.AppendLine()
 
         sb.Append("<div class=""tipsinfo""" & "> 买票请到12306 发货请到95306 中国铁路祝您旅途愉快 </div>")
