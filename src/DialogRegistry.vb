@@ -210,18 +210,18 @@ Public Class DialogRegistry
             If Key.OpenSubKey(sExt) Is Nothing Then
                 Dim newsubkey As RegistryKey = Key.CreateSubKey(sExt)
                 newsubkey.SetValue("", sKey)
-                ' OpenWithProgids entries are bare value names, so the value is written as
-                ' REG_NONE with empty data.
-                newsubkey.CreateSubKey("OpenWithProgids").SetValue(sKey, binValue, RegistryValueKind.None)
+                ' OpenWithProgids entries are bare value names: Explorer reads only the name, so the
+                ' value is written as empty binary data.
+                newsubkey.CreateSubKey("OpenWithProgids").SetValue(sKey, binValue, RegistryValueKind.Binary)
                 iOpt = 1
             Else
                 Dim subkey As RegistryKey = Key.OpenSubKey(sExt, True)
                 subkey.SetValue("", sKey)
                 If subkey.OpenSubKey("OpenWithProgids") Is Nothing Then
-                    subkey.CreateSubKey("OpenWithProgids").SetValue(sKey, binValue, RegistryValueKind.None)
+                    subkey.CreateSubKey("OpenWithProgids").SetValue(sKey, binValue, RegistryValueKind.Binary)
                     iOpt = 1
                 ElseIf subkey.OpenSubKey("OpenWithProgids").GetValue(sKey, "N").ToString = "N" Then
-                    subkey.OpenSubKey("OpenWithProgids", True).SetValue(sKey, binValue, RegistryValueKind.None)
+                    subkey.OpenSubKey("OpenWithProgids", True).SetValue(sKey, binValue, RegistryValueKind.Binary)
                     iOpt = 1
                 End If
                 subkey = Nothing
@@ -263,7 +263,7 @@ Public Class DialogRegistry
             Try
                 Key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts", True).CreateSubKey(CStr(sExt))
                 iStep = 16 ' create file ext name under auto open
-                Key.CreateSubKey("OpenWithProgids").SetValue(sDocumentType, binValue, RegistryValueKind.None)
+                Key.CreateSubKey("OpenWithProgids").SetValue(sDocumentType, binValue, RegistryValueKind.Binary)
                 iStep = 18
             Catch ex As Exception
                 MsgBox("Failed to associate file extention " & sExt & " to this application." & vbCrLf & vbCrLf & ex.Message, 64 + 0, "不能建立文件关联")
@@ -282,7 +282,7 @@ Public Class DialogRegistry
                 If iStep < 15 Then
                     Return iStep
                 End If
-                Key.CreateSubKey("OpenWithProgids").SetValue(sDocumentType, binValue, RegistryValueKind.None)
+                Key.CreateSubKey("OpenWithProgids").SetValue(sDocumentType, binValue, RegistryValueKind.Binary)
                 iStep = 18
             Else
                 If Key.OpenSubKey("OpenWithProgids").GetValue(sDocumentType, "N").ToString = "N" Then
@@ -295,7 +295,7 @@ Public Class DialogRegistry
                     If iStep < 17 Then
                         Return iStep
                     End If
-                    Key.SetValue(sDocumentType, binValue, RegistryValueKind.None)
+                    Key.SetValue(sDocumentType, binValue, RegistryValueKind.Binary)
                 End If
             End If
         End If

@@ -484,7 +484,7 @@ Module ModThis
 
         Const sTBName As String = "TaxBrowser"
         If Not sPara.Contains("/convert") Then
-            My.Computer.Clipboard.SetText(sPara)
+            If sPara.Length > 0 Then My.Computer.Clipboard.SetText(sPara)
 
             iPID = GetProcessIDof(sTBName)
             If iPID > 0 Then

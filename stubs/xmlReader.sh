@@ -1,0 +1,28 @@
+#!/usr/bin/env bash
+# Start script: lays the reader out the way its Windows paths expect and starts it with mono,
+# passing on its arguments (an invoice file, convert:FILE, view:FILE, /startBrowser).
+# Work folder: $XMLREADER_WORK, or work/ in the checkout. It is the current folder and HOME, so the
+# files the code names like C:\NORTETEC\..., the registry and the Desktop stay in it.
+set -e
+top=$(cd "$(dirname "$0")/.." && pwd)
+work=$(mkdir -p "${XMLREADER_WORK:-$top/work}" && cd "${XMLREADER_WORK:-$top/work}" && pwd)
+out=$top/src/bin/Debug/net48
+tb=$top/stubs/TaxBrowser/bin/Debug/net48
+[ -f "$out/xmlReader.exe" ] || dotnet build "$top/src/InvReader.vbproj" >&2
+[ -f "$tb/TaxBrowser.exe" ] || dotnet build "$top/stubs/TaxBrowser/TaxBrowser.vbproj" >&2
+# A file named relative to the caller's folder is passed on with its full path.
+case ${1-} in convert:*|view:*) set -- "${1%%:*}:$(realpath "${1#*:}")";; ""|/*) ;; *) set -- "$(realpath "$1")";; esac
+cd "$work"
+# Form1 runs as the reader in a folder whose name ends in \Debug; it joins names to that folder
+# with "\", which names files beside it.
+app='bin\Debug'
+mkdir -p "$app" && cp -r "$out"/. "$app"/
+for f in zxing.dll ICSharpCode.SharpZipLib.dll taxb.ofd; do cp "$app/$f" "$app\\$f"; done
+# The keys every Windows profile has.
+mkdir -p .mono/registry/CurrentUser/Software/Classes Desktop \
+  .mono/registry/CurrentUser/Software/Microsoft/Windows/CurrentVersion/Explorer/FileExts
+# The eTax365 setting names the folder where the TaxBrowser stand-in is installed: the code checks
+# <folder>\Sys\TaxBrowser.exe and mono starts <folder>/Sys/TaxBrowser.exe.
+mkdir -p eTax365/Sys && cp "$tb"/TaxBrowser.exe eTax365/Sys/ && ln -sf eTax365/Sys/TaxBrowser.exe 'eTax365\Sys\TaxBrowser.exe'
+printf '<?xml version="1.0" standalone="yes"?>\n<DocumentElement><Qian><Item>eTax365</Item><F1>%s/eTax365</F1></Qian></DocumentElement>\n' "$work" > '\Qian.tbl'
+HOME=$work exec mono "$work/$app/xmlReader.exe" "$@"
