@@ -12,6 +12,6 @@ Public Class WScriptShortcut
     Public FullName As String = "", TargetPath As String = "", WorkingDirectory As String = ""
 
     Public Sub Save()
-        IO.File.WriteAllText(FullName, "[InternetShortcut]" & vbCrLf & "TargetPath=" & TargetPath & vbCrLf & "WorkingDirectory=" & WorkingDirectory & vbCrLf)
+        IO.File.WriteAllText(FullName, "[Shortcut]" & vbCrLf & "TargetPath=" & TargetPath & vbCrLf & "WorkingDirectory=" & WorkingDirectory & vbCrLf)
     End Sub
 End Class

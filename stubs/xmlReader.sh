@@ -3,10 +3,11 @@
 # passing on its arguments (an invoice file, convert:FILE, view:FILE, /startBrowser).
 # Work folder: $XMLREADER_WORK, or work/ in the checkout. It is the current folder and HOME, so the
 # files the code names like C:\NORTETEC\..., the registry and the Desktop stay in it.
+# The tests set XMLREADER_BUILD to their build output and XMLREADER_EXE to their driver.
 set -e
 top=$(cd "$(dirname "$0")/.." && pwd)
 work=$(mkdir -p "${XMLREADER_WORK:-$top/work}" && cd "${XMLREADER_WORK:-$top/work}" && pwd)
-out=$top/src/bin/Debug/net48
+out=${XMLREADER_BUILD:-$top/src/bin/Debug/net48}
 tb=$top/stubs/TaxBrowser/bin/Debug/net48
 [ -f "$out/xmlReader.exe" ] || dotnet build "$top/src/InvReader.vbproj" >&2
 [ -f "$tb/TaxBrowser.exe" ] || dotnet build "$top/stubs/TaxBrowser/TaxBrowser.vbproj" >&2
@@ -18,11 +19,14 @@ cd "$work"
 app='bin\Debug'
 mkdir -p "$app" && cp -r "$out"/. "$app"/
 for f in zxing.dll ICSharpCode.SharpZipLib.dll taxb.ofd; do cp "$app/$f" "$app\\$f"; done
-# The keys every Windows profile has.
-mkdir -p .mono/registry/CurrentUser/Software/Classes Desktop \
-  .mono/registry/CurrentUser/Software/Microsoft/Windows/CurrentVersion/Explorer/FileExts
-# The eTax365 setting names the folder where the TaxBrowser stand-in is installed: the code checks
-# <folder>\Sys\TaxBrowser.exe and mono starts <folder>/Sys/TaxBrowser.exe.
+# The keys every Windows profile has (Mono keeps them as lower-case folders).
+mkdir -p .mono/registry/CurrentUser/software/classes Desktop \
+  .mono/registry/CurrentUser/software/microsoft/windows/currentversion/explorer/fileexts
+# The eTax365 setting names the folder of the TaxBrowser stand-in: the code checks for
+# <folder>\Sys\TaxBrowser.exe, a file of that name beside the folder, and mono starts it as
+# <folder>/Sys/TaxBrowser.exe through that name, so that its TaxBrowser.log is written here.
 mkdir -p eTax365/Sys && cp "$tb"/TaxBrowser.exe eTax365/Sys/ && ln -sf eTax365/Sys/TaxBrowser.exe 'eTax365\Sys\TaxBrowser.exe'
-printf '<?xml version="1.0" standalone="yes"?>\n<DocumentElement><Qian><Item>eTax365</Item><F1>%s/eTax365</F1></Qian></DocumentElement>\n' "$work" > '\Qian.tbl'
-HOME=$work exec mono "$work/$app/xmlReader.exe" "$@"
+# GetQFSettings finds \Qian.tbl, which DataTable.ReadXml reads as Qian.tbl.
+printf '<?xml version="1.0" standalone="yes"?>\n<DocumentElement><Qian><Item>eTax365</Item><F1>%s/eTax365</F1></Qian></DocumentElement>\n' "$work" > Qian.tbl
+ln -sf Qian.tbl '\Qian.tbl'
+HOME=$work exec mono "$work/$app/${XMLREADER_EXE:-xmlReader.exe}" "$@"
