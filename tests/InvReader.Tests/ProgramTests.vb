@@ -1,0 +1,84 @@
+''' <summary>
+''' The jobs as a user runs them: the program started by its start script, with or without a file.
+''' </summary>
+Public Class ProgramTests
+    <Fact>
+    Sub Start_ShowsInstallerScreen()
+        Dim sOut As String = StartProgram(NewWork(), "")
+        Assert.Contains("FORM Form1|NORTETEC 电子发票阅读器|", sOut)
+        Assert.Contains("|安装|卸载|", sOut)
+        Assert.Contains("|C:\NORTETEC|", sOut)
+    End Sub
+
+    <Fact>
+    Sub Install_CopiesFilesRegistersTypesAndMakesShortcut()
+        Dim sWork As String = NewWork()
+        Dim sOut As String = StartProgram(sWork, "", "DRIVER_CLICK=安装")
+        Assert.Contains("MSG 恭喜，已顺利安装", sOut)
+        For Each sFile As String In {"zxing.dll", "ICSharpCode.SharpZipLib.dll", "taxb.ofd", "xmlReader.exe", "XML格式数电票阅读器.exe"}
+            Assert.True(File.Exists(Path.Combine(sWork, "C:\NORTETEC\" & sFile)), sFile)
+        Next
+        Assert.True(File.Exists(Path.Combine(sWork, "\mivoMex\4403.png")))
+        Dim sKeys As String = Path.Combine(sWork, ".mono/registry/CurrentUser/software")
+        Assert.Contains("XML.Document", File.ReadAllText(sKeys & "/classes/.xml/values.xml"))
+        Assert.Contains("C:\NORTETEC\xmlReader.exe %1", File.ReadAllText(sKeys & "/classes/ofd.document/shell/open/command/values.xml"))
+        Assert.Contains("Inv.Document", File.ReadAllText(sKeys & "/microsoft/windows/currentversion/explorer/fileexts/.zip/openwithprogids/values.xml"))
+        Assert.Contains("TargetPath=C:\NORTETEC\XML格式数电票阅读器.exe", File.ReadAllText(Path.Combine(sWork, "Desktop\XML格式数电票阅读器.lnk")))
+    End Sub
+
+    <Fact>
+    Sub Uninstall_AsksThenCloses()
+        Dim sOut As String = StartProgram(NewWork(), "", "DRIVER_CLICK=卸载")
+        Assert.Contains("MSG 确认要卸载 XML格式数电票阅读器吗？", sOut)
+        Assert.DoesNotContain("FORM Form1", sOut.Substring(sOut.IndexOf("FORM Form1") + 1))
+    End Sub
+
+    <Fact>
+    Sub Viewer_OfInstalledReader_PicksFileAndOpensIt()
+        Dim sWork As String = NewWork()
+        File.WriteAllText(Path.Combine(sWork, "C:\NORTETEC\XML格式数电票阅读器.exe"), "")
+        Dim sOut As String = StartProgram(sWork, "", "DRIVER_CLICK=查看", "DRIVER_PICK=" & Data("invoice.xml"))
+        Assert.Contains("|查看|", sOut)
+        Assert.Contains("FORM DialogForm|Open|", sOut)
+        Assert.Contains("FORM FrmMain|查看与打印全电发票|", sOut)
+        Assert.Contains("|24322000000012345678" & vbLf, sOut)
+    End Sub
+
+    <Fact>
+    Sub Start_WithFile_OpensReaderOfItsKind()
+        For Each sCase As String() In {
+                ({"railway1.xml", "FrmRailway", "24319166100000008588"}),
+                ({"air.xml", "FrmAir", "24512000000087654321"}),
+                ({"transport.xml", "FrmTransport", "24322000000011112222"}),
+                ({"invoice.xml", "FrmMain", "24322000000012345678"}),
+                ({Pack("invoice.xml", ".zip"), "FrmMain", "24322000000012345678"}),
+                ({Pack("air-ofd", ".ofd"), "FrmAir", "24612000000087654321"}),
+                ({"view:" & Data("invoice.xml"), "FrmBrowser", "24322000000012345678"}),
+                ({"notinvoice.xml", "FrmBrowser|" & Data("notinvoice.xml"), ""})}
+            Dim sArg As String = If(sCase(0).Contains("/"), sCase(0), Data(sCase(0)))
+            Dim sOut As String = StartProgram(NewWork(), sArg)
+            Dim sLine As String = sOut.Split(vbLf).FirstOrDefault(Function(s) s.StartsWith("FORM " & sCase(1) & "|"))
+            Assert.True(sLine IsNot Nothing, sArg & vbLf & sOut)
+            Assert.EndsWith("|" & sCase(2), sLine)
+        Next
+    End Sub
+
+    <Fact>
+    Sub Convert_PutsNumberAndPageOnClipboard()
+        For Each sCase As String() In {
+                ({"invoice.xml", "24322000000012345678", "北京样例贸易有限公司"}),
+                ({"air.xml", "24512000000087654321", "王五"}),
+                ({"transport.xml", "24322000000011112222", "孙七"})}
+            Dim sOut As String = StartProgram(NewWork(), "convert:" & Data(sCase(0)), "DRIVER_CLIP=1")
+            Assert.Contains("CLIP html4Inv " & sCase(1) & ":<html>", sOut)
+            Assert.Contains(Net.WebUtility.HtmlEncode(sCase(2)), sOut.Substring(sOut.IndexOf("CLIP ")))
+        Next
+    End Sub
+
+    <Fact>
+    Sub CheckButton_StartsTaxBrowserWithTheInvoicesRequest()
+        Dim sWork As String = NewWork()
+        StartProgram(sWork, Data("invoice.xml"), "DRIVER_CLICK=发票查验")
+        Assert.Equal("/inv-veri:;24322000000012345678;20240501;1130.00" & vbLf, File.ReadAllText(Path.Combine(sWork, "TaxBrowser.log")))
+    End Sub
+End Class
