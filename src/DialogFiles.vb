@@ -25,16 +25,16 @@ Public Class DialogFiles
         End Get
     End Property
 
-    Private Sub DialogFiles_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    ''' <summary>
+    ''' Shows the system's file dialog in place of this form and keeps its result in DialogResult.
+    ''' </summary>
+    Public Shadows Function ShowDialog() As DialogResult
         Using oDialog As New OpenFileDialog
             oDialog.Filter = "数电票文件 (*.xml;*.inv;*.ofd;*.zip)|*.xml;*.inv;*.ofd;*.zip"
             If Not String.IsNullOrEmpty(sFolder) Then oDialog.InitialDirectory = sFolder
-            If oDialog.ShowDialog() = DialogResult.OK Then
-                sFileName = oDialog.FileName
-                Me.DialogResult = DialogResult.OK
-            Else
-                Me.DialogResult = DialogResult.Cancel
-            End If
+            Me.DialogResult = oDialog.ShowDialog()
+            If Me.DialogResult = DialogResult.OK Then sFileName = oDialog.FileName
         End Using
-    End Sub
+        Return Me.DialogResult
+    End Function
 End Class

@@ -26,12 +26,10 @@ Public Class FrmMain
         Dim sXML As String = ""
         Q_FileFrom = sFileAddress
         iShown = -1
-        If sFileAddress.EndsWith(".xml", StringComparison.OrdinalIgnoreCase) Or sFileAddress.EndsWith(".inv", StringComparison.OrdinalIgnoreCase) Then
-            sXML = My.Computer.FileSystem.ReadAllText(sFileAddress)
-        ElseIf sFileAddress.EndsWith(".ofd", StringComparison.OrdinalIgnoreCase) Then
+        If sFileAddress.EndsWith(".ofd", StringComparison.OrdinalIgnoreCase) Then
             If GetFirstPage().Contains("航空运输电子客票") Then ShowReader(FrmAir) Else ShowReader(FrmTransport)
             Return
-        Else
+        ElseIf Not (sFileAddress.EndsWith(".xml", StringComparison.OrdinalIgnoreCase) Or sFileAddress.EndsWith(".inv", StringComparison.OrdinalIgnoreCase)) Then
             Try
                 sXML = FrmSharpZip.ExtractPageContent(sFileAddress)
             Catch ex As Exception
@@ -47,6 +45,7 @@ Public Class FrmMain
                 Return
             End If
         End If
+        ' An .xml or .inv file is read by Anaylyze4XML itself.
         If Anaylyze4XML(sXML) > 0 Then
             Q_Base64QR = GetQrCodeWithTax()
             iShown = 1

@@ -23,7 +23,6 @@ Module Driver
                     Catch ex As Exception
                         Console.WriteLine("ERROR " & ex.ToString.Replace(vbLf, " "))
                     End Try
-                    If Not oForm.IsDisposed Then oForm.Close()
                 End If
             End Sub, True)
         AppDomain.CurrentDomain.ExecuteAssembly(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "xmlReader.exe"), args)

@@ -15,6 +15,7 @@ Public Class ProgramTests
         Dim sWork As String = NewWork()
         Dim sOut As String = StartProgram(sWork, "", "DRIVER_CLICK=安装")
         Assert.Contains("MSG 恭喜，已顺利安装", sOut)
+        Assert.DoesNotContain("ERROR", sOut)
         For Each sFile As String In {"zxing.dll", "ICSharpCode.SharpZipLib.dll", "taxb.ofd", "xmlReader.exe", "XML格式数电票阅读器.exe"}
             Assert.True(File.Exists(Path.Combine(sWork, "C:\NORTETEC\" & sFile)), sFile)
         Next
@@ -24,6 +25,8 @@ Public Class ProgramTests
         Assert.Contains("C:\NORTETEC\xmlReader.exe %1", File.ReadAllText(sKeys & "/classes/ofd.document/shell/open/command/values.xml"))
         Assert.Contains("Inv.Document", File.ReadAllText(sKeys & "/microsoft/windows/currentversion/explorer/fileexts/.zip/openwithprogids/values.xml"))
         Assert.Contains("TargetPath=C:\NORTETEC\XML格式数电票阅读器.exe", File.ReadAllText(Path.Combine(sWork, "Desktop\XML格式数电票阅读器.lnk")))
+        ' The next start is the installed reader's.
+        Assert.Contains("|查看|卸载|", StartProgram(sWork, ""))
     End Sub
 
     <Fact>

@@ -4,12 +4,13 @@ Imports System.Reflection
 ''' Answers the windows that a job opens on this thread: each message box is recorded in Messages
 ''' and answered OK; every other form is recorded in Seen once it shows and handed to
 ''' OnForm, which runs from the message loop, once its Load is done. With CloseTop, the topmost form
-''' is closed once it has been seen and OnForm has run.
+''' is closed once it has been seen and OnForm is done with it.
 ''' </summary>
 Public Class Watcher
     Implements IDisposable
     Public ReadOnly Messages As New List(Of String)
     Public ReadOnly Seen As New List(Of Form)
+    Private ReadOnly Busy As New List(Of Form)
     Private ReadOnly OnForm As Action(Of Form), CloseTop As Boolean
     Private WithEvents oTimer As New Timer With {.Interval = 100}
 
@@ -21,7 +22,7 @@ Public Class Watcher
 
     Private Sub Tick(sender As Object, e As EventArgs) Handles oTimer.Tick
         Dim oForms As List(Of Form) = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToList()
-        If CloseTop AndAlso oForms.Count > 0 AndAlso Seen.Contains(oForms.Last) AndAlso oForms.Last.GetType.Name <> "MessageBoxForm" Then oForms.Last.Close()
+        If CloseTop AndAlso oForms.Count > 0 AndAlso Seen.Contains(oForms.Last) AndAlso Not Busy.Contains(oForms.Last) AndAlso oForms.Last.GetType.Name <> "MessageBoxForm" Then oForms.Last.Close()
         For Each oForm As Form In oForms
             ' A form is taken once its Load is done (Mono's is_loaded).
             If Seen.Contains(oForm) OrElse Not Field(oForm, "is_loaded") Then Continue For
@@ -34,7 +35,11 @@ Public Class Watcher
                 oAnswer.PerformClick()
             ElseIf OnForm IsNot Nothing Then
                 ' Later, from the message loop: the timer does not tick inside its own handler.
-                oForm.BeginInvoke(OnForm, oForm)
+                Busy.Add(oForm)
+                oForm.BeginInvoke(Sub()
+                                      OnForm(oForm)
+                                      Busy.Remove(oForm)
+                                  End Sub)
             End If
         Next
     End Sub
