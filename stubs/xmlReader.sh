@@ -22,9 +22,9 @@ for f in zxing.dll ICSharpCode.SharpZipLib.dll taxb.ofd; do cp "$app/$f" "$app\\
 # The keys every Windows profile has (Mono keeps them as lower-case folders).
 mkdir -p .mono/registry/CurrentUser/software/classes Desktop \
   .mono/registry/CurrentUser/software/microsoft/windows/currentversion/explorer/fileexts
-# The eTax365 setting names the folder of the TaxBrowser stand-in: the code checks for
-# <folder>\Sys\TaxBrowser.exe, a file of that name beside the folder, and mono starts it as
-# <folder>/Sys/TaxBrowser.exe through that name, so that its TaxBrowser.log is written here.
+# The eTax365 setting names the folder of the TaxBrowser stand-in. The code checks for and starts
+# <folder>\Sys\TaxBrowser.exe, a name here that leads to <folder>/Sys/TaxBrowser.exe; started by
+# that name, the stand-in writes its TaxBrowser.log here.
 mkdir -p eTax365/Sys && cp "$tb"/TaxBrowser.exe eTax365/Sys/ && ln -sf eTax365/Sys/TaxBrowser.exe 'eTax365\Sys\TaxBrowser.exe'
 # GetQFSettings finds \Qian.tbl, which DataTable.ReadXml reads as Qian.tbl.
 printf '<?xml version="1.0" standalone="yes"?>\n<DocumentElement><Qian><Item>eTax365</Item><F1>%s/eTax365</F1></Qian></DocumentElement>\n' "$work" > Qian.tbl

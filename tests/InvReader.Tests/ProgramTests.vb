@@ -79,9 +79,10 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Sub CheckButton_StartsTaxBrowserWithTheInvoicesRequest()
+    Sub CheckButtonAndStartBrowser_StartTaxBrowserWithTheRequest()
         Dim sWork As String = NewWork()
         StartProgram(sWork, Data("invoice.xml"), "DRIVER_CLICK=发票查验")
-        Assert.Equal("/inv-veri:;24322000000012345678;20240501;1130.00" & vbLf, File.ReadAllText(Path.Combine(sWork, "TaxBrowser.log")))
+        StartProgram(sWork, "/startBrowser")
+        Assert.Equal("/inv-veri:;24322000000012345678;20240501;1130.00" & vbLf & "/inv-veri:" & vbLf, File.ReadAllText(Path.Combine(sWork, "TaxBrowser.log")))
     End Sub
 End Class
