@@ -776,9 +776,8 @@ Public Class FrmBrowser
 
     ''' <summary>
     ''' Fills the shared invoice fields and dtLines from the XML text given, or else from the XML at
-    ''' sFileFrom. Returns -1 when
-    ''' LabelName is missing, -2 for the two seller IDs below, and 1 otherwise. Other required nodes
-    ''' that are missing throw instead of returning.
+    ''' sFileFrom. Returns -1 when LabelName is missing, -2 for the two seller IDs below, and 1
+    ''' otherwise. Other required nodes that are missing throw instead of returning.
     ''' </summary>
     Protected Function Anaylyze4XML(Optional ByVal oDoc As String = "") As Int32
         Dim iStep As Int32 = 1

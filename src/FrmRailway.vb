@@ -203,7 +203,7 @@ Public Class FrmRailway
         If String.IsNullOrEmpty(sFileFrom) Then
             sb.Append("<html><head><title>电子发票（铁路电子客票）" & ModThis.sInvNo & "</title>")
         Else
-            sb.Append("<html><head><title>" & HtmlText(sFileFrom) & "</title>")
+            sb.Append("<html><head><title>" & sFileFrom & "</title>")
         End If
         sb.AppendLine()
 
