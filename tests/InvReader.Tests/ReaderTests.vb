@@ -57,6 +57,21 @@ Public Class ReaderTests
     End Sub
 
     <Fact>
+    Sub FrmMain_InvoiceOfBarredSeller_GivesMessageAndCloses()
+        Dim sFile As String = Path.Combine(NewWork(), "barred.xml")
+        File.WriteAllText(sFile, File.ReadAllText(Data("invoice.xml")).Replace("91320100MA1XYZ0001", "91310000785635742P"))
+        Assert.Equal({"发票异常，不能正常显示。Error Type 563"}, Open(New FrmMain, sFile).Messages)
+    End Sub
+
+    <Fact>
+    Sub GetTaxRegion_PicksTheSealOfTheSellersRegion()
+        For Each sCase As String() In {({"91440300MA5DEF0004", "4403"}), ({"91440100MA5DEF0004", "44"}), ({"91330200MA2AAA0001", "3302"}), ({"12110000MA0ABC0002", ""})}
+            GetTaxRegion(sCase(0))
+            Assert.Equal(sCase(1), sRegID)
+        Next
+    End Sub
+
+    <Fact>
     Sub DialogFiles_ReturnsChosenFileAndNothingOnCancel()
         For Each sPick As String In {Data("invoice.xml"), ""}
             Dim oDialog As New DialogFiles With {.Q_Job = 10, .Q_Folder = Data("")}
