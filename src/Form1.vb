@@ -259,6 +259,7 @@ Public Class Form1
 
     Private Sub ShowListOrChooseFile2Open()
         Dim sFile As String = ""
+        If CheckFiling2Show() > 0 Then Return
 
         With DialogFiles
             .Q_Job = 10

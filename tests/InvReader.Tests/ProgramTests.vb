@@ -1,3 +1,5 @@
+Imports Inv_Reader
+
 ''' <summary>
 ''' The jobs as a user runs them: the program started by its start script, with or without a file.
 ''' </summary>
@@ -45,6 +47,27 @@ Public Class ProgramTests
         Assert.Contains("FORM DialogForm|Open|", sOut)
         Assert.Contains("FORM FrmMain|查看与打印全电发票|", sOut)
         Assert.Contains("|24322000000012345678" & vbLf, sOut)
+    End Sub
+
+    <Fact>
+    Sub Viewer_WithArchive_ListsItAndOpensTheChosenInvoiceOrNothing()
+        For Each sButton As String In {"查 看", "退 出"}
+            Dim sWork As String = NewWork()
+            File.WriteAllText(Path.Combine(sWork, "C:\NORTETEC\XML格式数电票阅读器.exe"), "")
+            ' The archive table as the other program writes it, and the files that its rows name.
+            Dim dtArchive As DataTable = MakeMyTable("List1", 2, "FPDM,InvNo,KPRQ,VCODE,Buyer,CostCAT,Amt,Tax,Amount,VNAME,VTAXID,Mark,VAT,Created", "@@D@@@...@@##D", False, True, ",")
+            For Each sCase As String() In {({"air.xml", "24512000000087654321"}), ({"invoice.xml", "24322000000012345678"})}
+                dtArchive.Rows.Add(Nothing, "", sCase(1), #2024-05-01#, "xml")
+                File.Copy(Data(sCase(0)), Path.Combine(sWork, "C:\XML365\Received\2024\dz_" & sCase(1) & ".xml"))
+            Next
+            dtArchive.WriteXml(Path.Combine(sWork, "C:\XML365\Received\My" & Today.Year & ".tbl"))
+            Dim sOut As String = StartProgram(sWork, "", "DRIVER_CLICK=查看," & sButton)
+            Assert.Contains("FORM DlgList|查看已归档的发票|", sOut)
+            Assert.Contains(",24512000000087654321,", sOut)
+            Assert.Contains(",24322000000012345678,", sOut)
+            Assert.DoesNotContain("FORM DialogForm", sOut)
+            Assert.Equal(sButton = "查 看", sOut.Contains("FORM FrmAir|"))
+        Next
     End Sub
 
     <Fact>
