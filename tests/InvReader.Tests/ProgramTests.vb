@@ -32,6 +32,17 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
+    Sub Install_ThenInvoiceShown_KeepsTheSealOfItsRegion()
+        Dim sWork As String = NewWork()
+        StartProgram(sWork, "", "DRIVER_CLICK=安装")
+        Dim sFile As String = Path.Combine(sWork, "shenzhen.xml")
+        File.WriteAllText(sFile, File.ReadAllText(Data("invoice.xml")).Replace("91320100MA1XYZ0001", "91440300MA5DEF0004"))
+        StartProgram(sWork, sFile)
+        Assert.Contains("<image src=""data:image/png;base64,", StartProgram(sWork, "convert:" & sFile, "DRIVER_CLIP=1"))
+        Assert.True(File.Exists(Path.Combine(sWork, "\mivoMex\4403.png")))
+    End Sub
+
+    <Fact>
     Sub Uninstall_AsksThenCloses()
         Dim sOut As String = StartProgram(NewWork(), "", "DRIVER_CLICK=卸载")
         Assert.Contains("MSG 确认要卸载 XML格式数电票阅读器吗？", sOut)
