@@ -449,7 +449,7 @@ Public Class FrmAir
             Dim mstream As New System.IO.MemoryStream()
             Dim bmap As New Bitmap(imgQR)
             bmap.Save(mstream, System.Drawing.Imaging.ImageFormat.Png)
-            Dim arImage() As Byte = mstream.GetBuffer()
+            Dim arImage() As Byte = mstream.ToArray()
             sQR64 = Convert.ToBase64String(arImage)
         End If
 
@@ -895,7 +895,7 @@ NextIN:
             Dim mstream As New System.IO.MemoryStream()
             Dim bmap As New Bitmap(imgQR)
             bmap.Save(mstream, System.Drawing.Imaging.ImageFormat.Png)
-            Dim arImage() As Byte = mstream.GetBuffer()
+            Dim arImage() As Byte = mstream.ToArray()
             sQR64 = Convert.ToBase64String(arImage)
         End If
         Me.Text = "bravaLix电子发票阅读器（ofd版式文件）"
@@ -1080,7 +1080,8 @@ NextIT2:
             Dim mstream As New System.IO.MemoryStream()
             Dim bmap As New Bitmap(sPic)
             bmap.Save(mstream, System.Drawing.Imaging.ImageFormat.Png)
-            Dim sLogo64 As String = Convert.ToBase64String(mstream.GetBuffer)
+            bmap.Dispose()
+            Dim sLogo64 As String = Convert.ToBase64String(mstream.ToArray)
 
             If iConvert2html = 2 Then
                 shtm2.Append("<tr height=""20"">")

@@ -161,11 +161,13 @@ Public Class FrmBrowser
                 End Using
                 oBitmap.Save(oMem, ImageFormat.Png)
             End Using
+            bmWaterMask.Dispose()
         Else
             bmMap.Save(oMem, ImageFormat.Png)
         End If
+        bmMap.Dispose()
 
-        Return Convert.ToBase64String(oMem.GetBuffer)
+        Return Convert.ToBase64String(oMem.ToArray)
 
     End Function
 
@@ -320,11 +322,12 @@ Public Class FrmBrowser
                 ' The page then falls back to the plain 40% title cell.
                 Dim oBmp As New Bitmap(sImage)
                 oBmp.Save(oMem, ImageFormat.Png)
+                oBmp.Dispose()
                 iSuccess = 1
             Catch ex As Exception
             End Try
             If iSuccess > 0 Then
-                Dim vPic As String = Convert.ToBase64String(oMem.GetBuffer)
+                Dim vPic As String = Convert.ToBase64String(oMem.ToArray)
                 Dim iTop As Int32 = 8
                 If iConvert2html = 2 Then iTop = 10
                 ' The seal sits absolutely inside a 36% cell so it overlaps the title. Clipboard

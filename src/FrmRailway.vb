@@ -169,7 +169,7 @@ Public Class FrmRailway
         Try
             Dim mstream As New System.IO.MemoryStream()
             myWriter.Write(sGraphCode).Save(mstream, System.Drawing.Imaging.ImageFormat.Png)
-            sQR64 = Convert.ToBase64String(mstream.GetBuffer())
+            sQR64 = Convert.ToBase64String(mstream.ToArray())
         Catch ex As Exception
         End Try
         Return 1
@@ -324,7 +324,8 @@ Public Class FrmRailway
             Dim mstream As New System.IO.MemoryStream()
             Dim bmap As New Bitmap(sPic)
             bmap.Save(mstream, System.Drawing.Imaging.ImageFormat.Png)
-            sb.Append("<img src=""data:image/png;base64," & Convert.ToBase64String(mstream.GetBuffer) & """" & " style=""position:absolute;top:8px;left:401;""" & " width=""178""" & " height=""119""" & ">")
+            bmap.Dispose()
+            sb.Append("<img src=""data:image/png;base64," & Convert.ToBase64String(mstream.ToArray) & """" & " style=""position:absolute;top:8px;left:401;""" & " width=""178""" & " height=""119""" & ">")
             sb.AppendLine()
         End If
 

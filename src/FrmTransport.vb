@@ -348,7 +348,7 @@ Public Class FrmTransport
             Dim ms = New MemoryStream()
             Dim tmpImg = New Bitmap(imgQR)
             tmpImg.Save(ms, ImageFormat.Png)
-            Dim bytes = ms.GetBuffer()
+            Dim bytes = ms.ToArray()
             sQR64 = Convert.ToBase64String(bytes)
         End If
 
@@ -870,7 +870,7 @@ Public Class FrmTransport
             Dim ms = New MemoryStream()
             Dim tmpImg = New Bitmap(imgQR)
             tmpImg.Save(ms, ImageFormat.Png)
-            Dim bytes = ms.GetBuffer()
+            Dim bytes = ms.ToArray()
             sQR64 = Convert.ToBase64String(bytes)
         End If
 
@@ -992,7 +992,8 @@ Public Class FrmTransport
             Dim ms = New MemoryStream()
             Dim tmpImg = New Bitmap(stampfile4seller)
             tmpImg.Save(ms, ImageFormat.Png)
-            Dim bytes = ms.GetBuffer()
+            tmpImg.Dispose()
+            Dim bytes = ms.ToArray()
             Dim stampstr As String = Convert.ToBase64String(bytes)
             ' The stamp sits absolutely positioned inside the relatively positioned cell, over the
             ' title. Both branches emit the ">" that closes the cell's opening tag, so that tag is

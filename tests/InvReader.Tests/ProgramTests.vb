@@ -109,6 +109,12 @@ Public Class ProgramTests
             Dim sOut As String = StartProgram(NewWork(), "convert:" & Data(sCase(0)), "DRIVER_CLIP=1")
             Assert.Contains("CLIP html4Inv " & sCase(1) & ":<html>", sOut)
             Assert.Contains(Net.WebUtility.HtmlEncode(sCase(2)), sOut.Substring(sOut.IndexOf("CLIP ")))
+            ' Each image holds its PNG alone, up to the IEND chunk's checksum.
+            Dim oImages = Text.RegularExpressions.Regex.Matches(sOut, "base64,([^""]+)""")
+            Assert.NotEmpty(oImages)
+            For Each oImage As Text.RegularExpressions.Match In oImages
+                Assert.Equal(New Byte() {&HAE, &H42, &H60, &H82}, Convert.FromBase64String(oImage.Groups(1).Value).Reverse.Take(4).Reverse)
+            Next
         Next
     End Sub
 
