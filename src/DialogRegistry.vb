@@ -28,8 +28,8 @@ Public Class DialogRegistry
     End Property
     ''' <summary>
     ''' Folder of the executable, without a trailing backslash, because "\" and the file name are
-    ''' appended. For example, "D:\Reader" gives the command "D:\Reader\" &amp; sAppName &amp; "
-    ''' %1". It must be set before Load runs.
+    ''' appended. For example, "D:\Reader" gives the command "D:\Reader\xmlReader.exe" "%1", quoted
+    ''' so that a folder or file with spaces stays one argument. It must be set before Load runs.
     ''' </summary>
     Public WriteOnly Property Q_Path4App() As String
         Set(ByVal values As String)
@@ -81,7 +81,8 @@ Public Class DialogRegistry
         ' Registers sExt for the current user: App Paths entry, ProgID class with its open
         ' command, extension default, then Explorer FileExts. It returns 0 when App Paths cannot
         ' be opened and 10 when it completes. iOpt tracks changes: 0 means none, 1 means something
-        ' was written, 2 means the class had a Shell key whose command still needs checking.
+        ' was written, 2 (3 after a new description) means the class had a Shell key whose command
+        ' still needs checking.
         Dim Key As RegistryKey
         Dim sKey As String = "Inv.Document"
         Dim sDiscrip As String = "XML格式数电票"
@@ -107,7 +108,9 @@ Public Class DialogRegistry
             ' If key does not exist, then create a new one
             Key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\App Paths", True)
             If Key Is Nothing Then
-                Key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion", True).CreateSubKey("App Paths")
+                Dim parentKey As RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion", True)
+                Key = parentKey.CreateSubKey("App Paths")
+                parentKey.Close()
             End If
             iStep = 1
         Catch ex As Exception
@@ -119,14 +122,18 @@ Public Class DialogRegistry
         Else
             ' The default value is the full executable path and "Path" is its folder. Both are
             ' rewritten on every call, so a moved folder is picked up.
-            If Key.OpenSubKey(sAppName) Is Nothing Then
+            Dim probeKey As RegistryKey = Key.OpenSubKey(sAppName)
+            If probeKey Is Nothing Then
                 Dim newsubkey As RegistryKey = Key.CreateSubKey(sAppName)
                 newsubkey.SetValue("", sPath & "\" & sAppName)
                 newsubkey.SetValue("Path", sPath & "\")
+                newsubkey.Close()
             Else
+                probeKey.Close()
                 Dim subkey As RegistryKey = Key.OpenSubKey(sAppName, True)
                 subkey.SetValue("", sPath & "\" & sAppName)
                 subkey.SetValue("Path", sPath & "\")
+                subkey.Close()
             End If
             Key.Close()
 
@@ -137,7 +144,7 @@ Public Class DialogRegistry
             If Key.OpenSubKey(sKey) Is Nothing Then
                 Dim newsubkey As RegistryKey = Key.CreateSubKey(sKey)
                 newsubkey.SetValue("", sDiscrip)
-                newsubkey.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", sPath & "\" & sAppName & " %1")
+                newsubkey.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", """" & sPath & "\" & sAppName & """ ""%1""")
                 iOpt = 1
             Else
                 Dim subkey As RegistryKey = Key.OpenSubKey(sKey, True)
@@ -152,27 +159,28 @@ Public Class DialogRegistry
                     iOpt = 1
                 End If
                 ' An existing Shell key is kept. Its command is checked below instead of being
-                ' recreated.
+                ' recreated; iOpt 3 means the description changed as well.
                 If subkey.OpenSubKey("Shell") Is Nothing Then
-                    subkey.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", sPath & "\" & sAppName & " %1")
+                    subkey.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", """" & sPath & "\" & sAppName & """ ""%1""")
                     iOpt = 1
                 Else
-                    iOpt = 2
+                    iOpt += 2
                 End If
                 subkey = Nothing
-                If iOpt = 2 Then
+                If iOpt >= 2 Then
                     'windows 10
                     Try
-                        ' If any key on the Shell\Open\Command path is missing, the exception is
-                        ' swallowed and iOpt stays 2, counting as a change.
-                        Dim cmdKey As RegistryKey = Key.OpenSubKey(sKey, True).OpenSubKey("Shell", True).OpenSubKey("Open", True).OpenSubKey("Command", True)
+                        ' Open and Command are created when missing. An exception is swallowed and
+                        ' iOpt stays 2 or 3, counting as a change.
+                        Dim cmdKey As RegistryKey = Key.OpenSubKey(sKey, True).OpenSubKey("Shell", True).CreateSubKey("Open").CreateSubKey("Command")
                         If cmdKey.GetValue("") Is Nothing Then
-                            cmdKey.SetValue("", sPath & "\" & sAppName & " %1")
-                        ElseIf Not cmdKey.GetValue("").ToString.Contains(sPath & "\" & sAppName) Then
-                            cmdKey.SetValue("", sPath & "\" & sAppName & " %1")
+                            cmdKey.SetValue("", """" & sPath & "\" & sAppName & """ ""%1""")
+                        ElseIf Not cmdKey.GetValue("").ToString.Contains("""" & sPath & "\" & sAppName & """") Then
+                            cmdKey.SetValue("", """" & sPath & "\" & sAppName & """ ""%1""")
                         Else
-                            ' The command already names this executable, so nothing changed.
-                            iOpt = 0
+                            ' The command already names this executable in quotes, so only the
+                            ' description may have changed.
+                            iOpt -= 2
                         End If
                         cmdKey = Nothing
                     Catch ex As Exception
@@ -181,7 +189,7 @@ Public Class DialogRegistry
             End If
 
             ' The extension's default value points to the ProgID. It is rewritten only when empty
-            ' or lacking the level's marker.
+            ' or naming another ProgID.
             If Key.OpenSubKey(sExt) Is Nothing Then
                 Key.CreateSubKey(sExt).SetValue("", sKey)
                 iOpt = 1
@@ -189,9 +197,7 @@ Public Class DialogRegistry
                 Dim subkey As RegistryKey = Key.OpenSubKey(sExt, True)
                 If subkey.GetValue("") Is Nothing Then
                     subkey.SetValue("", sKey) : iOpt = 1
-                ElseIf iLevel < 3 AndAlso Not subkey.GetValue("").ToString.Contains("XML") Then
-                    subkey.SetValue("", sKey) : iOpt = 1
-                ElseIf iLevel >= 3 AndAlso Not subkey.GetValue("").ToString.Contains("OFD") Then
+                ElseIf subkey.GetValue("").ToString <> sKey Then
                     subkey.SetValue("", sKey) : iOpt = 1
                 End If
                 subkey = Nothing
@@ -343,7 +349,7 @@ Public Class DialogRegistry
                 If Key Is Nothing Then
                     Key = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(sDocumentType)
                     Key.SetValue("", sDiscrib)
-                    Key.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", sPath4App & "\" & sAppName & " %1")
+                    Key.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", """" & sPath4App & "\" & sAppName & """ ""%1""")
                     Key.Close()
                 Else
                     Key.Close()
@@ -370,6 +376,7 @@ Public Class DialogRegistry
                 End If
             Else
                 If Key.OpenSubKey("OpenWithProgids") Is Nothing Then
+                    Key.Close()
                     Try
                         Key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sSubPath, True)
                         iStep = 15 'create OpenWithProgids key under auto open
@@ -495,20 +502,20 @@ Public Class DialogRegistry
                 End If
             End If
             Try
-                key.CreateSubKey("shell").CreateSubKey("open").CreateSubKey("command").SetValue("", sPath4App & "\" & sAppName & " %1")
+                key.CreateSubKey("shell").CreateSubKey("open").CreateSubKey("command").SetValue("", """" & sPath4App & "\" & sAppName & """ ""%1""")
                 iStep = 10
                 key.Close()
             Catch ex As Exception
             End Try
         Else
             '9
-            If CStr(key.OpenSubKey("shell\open\command").GetValue("", "")).Contains("") Then 'sAppName by defult and contain directory
+            If CStr(key.OpenSubKey("shell\open\command").GetValue("", "")).Contains("""" & sPath4App & "\" & sAppName & """") Then 'sAppName by defult and contain directory
                 iStep = 10
             End If
             If iStep < 10 Then
                 Try
-                    key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sSubentry & "\shell\open\command", True)
-                    key.OpenSubKey("shell\open\command", True).SetValue("", sPath4App & "\" & sAppName & " %1")
+                    key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sSubentry, True)
+                    key.OpenSubKey("shell\open\command", True).SetValue("", """" & sPath4App & "\" & sAppName & """ ""%1""")
                     iStep = 10
                     key.Close()
                 Catch ex As Exception

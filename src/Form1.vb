@@ -589,7 +589,7 @@ Public Class Form1
                 .Dispose()
             End With
 
-            If iStart > 0 Then
+            If iStart = DialogResult.OK Then
                 '创建快捷方式
                 CreateMyShortcut(sPath)
                 MsgBox("恭喜，已顺利安装XML格式数电票阅读器，双击数电票文件即可轻松查看!", vbOKOnly Or vbInformation, "XML/OFD 数电票阅读器")

@@ -15,6 +15,10 @@ Public Class ProgramTests
     <Fact>
     Sub Install_CopiesFilesRegistersTypesAndMakesShortcut()
         Dim sWork As String = NewWork()
+        Dim sKeys As String = Path.Combine(sWork, ".mono/registry/CurrentUser/software")
+        ' An earlier install's open command, unquoted.
+        Directory.CreateDirectory(sKeys & "/classes/xml.document/shell/open/command")
+        File.WriteAllText(sKeys & "/classes/xml.document/shell/open/command/values.xml", "<values><value name="""" type=""string"">C:\NORTETEC\xmlReader.exe %1</value></values>")
         Dim sOut As String = StartProgram(sWork, "", "DRIVER_CLICK=安装")
         Assert.Contains("MSG 恭喜，已顺利安装", sOut)
         Assert.DoesNotContain("ERROR", sOut)
@@ -22,9 +26,10 @@ Public Class ProgramTests
             Assert.True(File.Exists(Path.Combine(sWork, "C:\NORTETEC\" & sFile)), sFile)
         Next
         Assert.True(File.Exists(Path.Combine(sWork, "\mivoMex\4403.png")))
-        Dim sKeys As String = Path.Combine(sWork, ".mono/registry/CurrentUser/software")
         Assert.Contains("XML.Document", File.ReadAllText(sKeys & "/classes/.xml/values.xml"))
-        Assert.Contains("C:\NORTETEC\xmlReader.exe %1", File.ReadAllText(sKeys & "/classes/ofd.document/shell/open/command/values.xml"))
+        For Each sClass As String In {"ofd.document", "xml.document"}
+            Assert.Contains("&quot;C:\NORTETEC\xmlReader.exe&quot; &quot;%1&quot;", File.ReadAllText(sKeys & "/classes/" & sClass & "/shell/open/command/values.xml"))
+        Next
         Assert.Contains("Inv.Document", File.ReadAllText(sKeys & "/microsoft/windows/currentversion/explorer/fileexts/.zip/openwithprogids/values.xml"))
         Assert.Contains("TargetPath=C:\NORTETEC\XML格式数电票阅读器.exe", File.ReadAllText(Path.Combine(sWork, "Desktop\XML格式数电票阅读器.lnk")))
         ' The next start is the installed reader's.
