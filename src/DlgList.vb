@@ -132,7 +132,8 @@ Public Class DlgList
     End Sub
 
     Private Sub DataGridView1_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView1.CellDoubleClick
-        ' A double-click runs the same selection path as the OK button.
+        ' A double-click on a row runs the same selection path as the OK button.
+        If e.RowIndex < 0 Then Return
         OK_Button.PerformClick()
     End Sub
 End Class

@@ -648,7 +648,12 @@ Public Class FrmReg
             sSQL = "SELECT UTID FROM s_ID0"
             Dim sqlCmd2 As SqlCommand = Me.conn.CreateCommand
             sqlCmd2.CommandText = sSQL
-            Dim objId As Object = sqlCmd2.ExecuteScalar
+            Dim objId As Object = Nothing
+            Try
+                objId = sqlCmd2.ExecuteScalar
+            Catch ex As Exception
+                ModThis.sMsgErr = "Error at step 4: " + ex.Message
+            End Try
 
             If Not objId Is Nothing Then
                 iNextId = CInt(objId.ToString)

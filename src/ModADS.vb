@@ -16,7 +16,7 @@ Module ModADS
         'return 2 if unlocked or nothing to unlock; 1 if the stream could not be deleted
         Try
             'make sure it's not read only
-            File.SetAttributes(sDestiFile, FileAttributes.Normal)
+            File.SetAttributes(sDestiFile, File.GetAttributes(sDestiFile) And Not FileAttributes.ReadOnly)
             'wait a moment
             Threading.Thread.Sleep(300)
         Catch e As Exception

@@ -22,6 +22,7 @@ Module ModUpgrade
         Dim sVersionNew365 As String = GetVersionNum("https://updates.example/Ver12.txt")
         If String.IsNullOrEmpty(sVersionNew365) Then Return
         If sVersionThis365 = sVersionNew365 Then Return '相同版本号不用升级
+        If Not IsNumeric(sVersionNew365) Then Return
         If Not IsNumeric(sVersionThis365) Then sVersionThis365 = "1.1"
         If CDbl(sVersionNew365) < CDbl(sVersionThis365) Then Return
         Dim sAppType1 As String = "TaxBrowser"
@@ -99,6 +100,7 @@ Module ModUpgrade
                             iUpgradeStep4 = 5
                         Catch ex As Exception
                             iUpgradeStep4 = 4
+                            MsgBox(ex.Message, MsgBoxStyle.Critical, "Failed to update " & sAppType1)
                         End Try
                     End If
                 End If
