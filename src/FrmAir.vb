@@ -29,8 +29,8 @@ Public Class FrmAir
     Dim sIssueStatus As String, sDomestic As String, sDrawer As String
     '
     Dim sExpire As String = ""
-    Dim station0 As String, station1 As String, station2 As String = "", sFare As String
-    Dim surCharge As String, sTaxRate As String = "", sFund As String, sInsurance As String = ""
+    Dim station0 As String, station1 As String, station2 As String = "", sFare As String = ""
+    Dim surCharge As String = "", sTaxRate As String = "", sFund As String = "", sInsurance As String = ""
     Dim sTicketNo As String = "", sOther As String = ""
     Dim dtFlight As DataTable
 
@@ -64,15 +64,15 @@ Public Class FrmAir
     ''' <summary>
     ''' Builds the checking text "inv-veri:;number;date;total", copies it and passes it to
     ''' StartTaxBrowser. The date loses its dashes and the total its thousands separators, so
-    ''' "2024-05-01" and "1,090.00" give "20240501" and "1090.00". The comma removal stays in
-    ''' sTotal.
+    ''' "2024-05-01" and "1,090.00" give "20240501" and "1090.00", and a "CNY" prefix is dropped.
+    ''' The comma removal stays in sTotal.
     ''' </summary>
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Dim sDate As String = sKPRQ.Replace("-", "")
         If sTotal.Contains(",") Then
             sTotal = sTotal.Replace(",", "")
         End If
-        Dim s1 As String = "inv-veri:;" & sInvNo & ";" & sDate & ";" & sTotal
+        Dim s1 As String = "inv-veri:;" & sInvNo & ";" & sDate & ";" & sTotal.Replace("CNY", "").Trim
         My.Computer.Clipboard.SetText(s1)
         StartTaxBrowser(s1)
     End Sub
@@ -378,11 +378,11 @@ Public Class FrmAir
         Catch ex As Exception
         End Try
         ' Kept apart from the block above, so a failure there does not stop these amounts from
-        ' being read.
+        ' being read. A missing amount node leaves that amount empty.
         Try
-            surCharge = sTicket.SelectSingleNode("FuelSurcharge").InnerText
-            sFund = sTicket.SelectSingleNode("CivilAviationDevelopmentFund").InnerText
-            sFare = sTicket.SelectSingleNode("Fare").InnerText
+            surCharge = If(sTicket.SelectSingleNode("FuelSurcharge")?.InnerText, "")
+            sFund = If(sTicket.SelectSingleNode("CivilAviationDevelopmentFund")?.InnerText, "")
+            sFare = If(sTicket.SelectSingleNode("Fare")?.InnerText, "")
         Catch ex As Exception
 
         End Try
@@ -424,6 +424,11 @@ Public Class FrmAir
 
             End Try
         Next
+        ' The page prints the first leg, so a ticket without a complete leg is not shown.
+        If dtFlight.Rows.Count < 1 Then
+            MsgBox("不是规范的航空运输客票电子行程单，无法查看", MsgBoxStyle.Information)
+            Return 0
+        End If
 
         ' The QR text carries the invoice number, the amount without tax plus the tax, and the
         ' issue date without dashes. For example, 1000 and 90 on 2024-05-01 give
@@ -489,7 +494,7 @@ Public Class FrmAir
             ' (1.43) is a stamp and a 100×100 image is the QR. Other ratios are ignored, and a
             ' later image of the same shape replaces an earlier one.
             If sEName.EndsWith(".png") Then
-                Dim img1 As Image = Image.FromStream(entry.Open)
+                Dim img1 As Image = New Bitmap(Image.FromStream(entry.Open))
                 Dim fScale As Double = img1.Width / img1.Height
                 If fScale > 1.3 And fScale < 1.7 Then
                     imgStamp = img1
@@ -598,7 +603,8 @@ NextIN:
         ''' ============================================
 
         Dim xmlDocForm As New Xml.XmlDocument()
-        xmlDocForm.InnerXml = sPageForm
+        ' Without a form the document stays empty, and the FormObject check below rejects it.
+        If Not String.IsNullOrEmpty(sPageForm) Then xmlDocForm.InnerXml = sPageForm
         nMgr1 = New Xml.XmlNamespaceManager(xmlDocForm.NameTable)
         nMgrn = "http://www.ofdspec.org/2016"
         nMgr1.AddNamespace("ofd", nMgrn)

@@ -172,7 +172,8 @@ Public Class FrmDwn
                 Return eState
             End If
 
-            fs.Seek(nPos, SeekOrigin.Current)
+            ' A server that ignores the range sends the whole file, which then replaces the part.
+            If response.StatusCode = HttpStatusCode.PartialContent Then fs.Seek(nPos, SeekOrigin.Current) Else fs.SetLength(0)
             Try
                 nRead = response.GetResponseStream().Read(bBuf, 0, 2560)
 
@@ -198,7 +199,16 @@ Public Class FrmDwn
         Else
             Dim fs As FileStream = File.Create(tempFile)
             Dim req As HttpWebRequest = HttpWebRequest.Create(uu)
-            Dim response As HttpWebResponse = req.GetResponse()
+            Dim response As HttpWebResponse
+            Try
+                response = req.GetResponse()
+            Catch ex As Exception
+                eState = -1
+                fs.Close()
+            End Try
+            If eState < 0 Then
+                Return eState
+            End If
             Try
                 nRead = response.GetResponseStream().Read(bBuf, 0, 2560)
 

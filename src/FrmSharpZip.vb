@@ -23,42 +23,45 @@ Public Class FrmSharpZip
 
         Dim i As Integer = 1
 
-        Do
-            entry = zipStream.GetNextEntry
-
-            'if null, end of file
-            If entry Is Nothing Then Exit Do
-
-            ' The match is case-sensitive, and only the first matching entry is read.
-            If (entry.Name.EndsWith(".xml")) Then
-                Dim raw As Stream = zFiles.GetInputStream(entry)
-                Dim relatStream As StreamReader = New StreamReader(raw, True)
-
-                Try
-                    sFileContent = relatStream.ReadToEnd
-
-                Catch ex As Exception
-                End Try
-
-                Try
-                    relatStream.Close()
-                Catch ex As Exception
-
-                End Try
-
-                'found this type, quit
-                Exit Do
-
-
-            End If
-
-            i += 1
-        Loop Until i > 6
-
         Try
-            zipStream.Dispose()
-        Catch ex As Exception
+            Do
+                entry = zipStream.GetNextEntry
 
+                'if null, end of file
+                If entry Is Nothing Then Exit Do
+
+                ' The match is case-sensitive, and only the first matching entry is read.
+                If (entry.Name.EndsWith(".xml")) Then
+                    Dim raw As Stream = zFiles.GetInputStream(entry)
+                    Dim relatStream As StreamReader = New StreamReader(raw, True)
+
+                    Try
+                        sFileContent = relatStream.ReadToEnd
+
+                    Catch ex As Exception
+                    End Try
+
+                    Try
+                        relatStream.Close()
+                    Catch ex As Exception
+
+                    End Try
+
+                    'found this type, quit
+                    Exit Do
+
+
+                End If
+
+                i += 1
+            Loop Until i > 6
+        Finally
+            Try
+                zipStream.Dispose()
+            Catch ex As Exception
+
+            End Try
+            zFiles.Close()
         End Try
 
         ExtractPageContent = sFileContent
@@ -89,11 +92,12 @@ Public Class FrmSharpZip
         ' iStep records how far processing got, so the message can name the failing step.
         Dim iStep As Integer = 0    '0 didin't even open the file
 
-        Dim zipStream As New ZipInputStream(File.OpenRead(sZipFile))
+        Dim zipStream As ZipInputStream = Nothing
         Dim entry As ZipEntry
         Dim sEntryName As String = ""
         Dim iExtraCond As Integer = 0   '0 -- unzip failed
         Try
+            zipStream = New ZipInputStream(File.OpenRead(sZipFile))
 
             iStep = 1
 
@@ -167,7 +171,12 @@ Public Class FrmSharpZip
     End Function
 
     Private Function ReadBytes(ByVal stream As Stream, ByVal length As Long) As Byte()
-        ' A negative size gives an empty array.
+        ' A negative size, unknown until the entry has been read, reads the entry to its end.
+        If length < 0 Then
+            Dim oMem As New MemoryStream()
+            stream.CopyTo(oMem)
+            Return oMem.ToArray()
+        End If
         Dim data As Byte() = New Byte(CInt(Math.Max(length, 0)) - 1) {}
 
         Dim offset As Integer = 0

@@ -395,7 +395,7 @@ Public Class FrmTransport
                 ' stamp and 100×100 is the QR code; other ratios are ignored. The stamp does not
                 ' count toward iCnt.
                 If directoryPath.EndsWith(".png") Then
-                    Dim img As Image = Image.FromStream(item.Open())
+                    Dim img As Image = New Bitmap(Image.FromStream(item.Open()))
                     Dim iTmp As Double = img.Width / img.Height
                     If iTmp > 1.3 And iTmp < 1.7 Then
                         imgStamp = img
@@ -499,7 +499,7 @@ Public Class FrmTransport
         ' xmlns:ofd=..." gives "X". A position below 1 for either marker rejects the tag,
         ' including an empty sCustomTag when the package has no CustomTag.xml.
         iPos1 = sCustomTag.IndexOf("<ofd:")
-        iPos2 = sCustomTag.IndexOf(" xmlns:ofd=", iPos1 + 5)
+        If iPos1 > 0 Then iPos2 = sCustomTag.IndexOf(" xmlns:ofd=", iPos1 + 5)
         If (iPos1 < 1) Or (iPos2 < 1) Then
             MsgBox("文件格式有变，无法正常读取", vbCritical)
             Return -1

@@ -271,10 +271,8 @@ Module ModThis
                     Optional blnUnderLine As Boolean = True,
                     Optional blnBold As Boolean = True)
         With sender
-            If Not (blnUnderLine And blnBold) Then
-                If blnUnderLine Then
-                    .Font = New Font(.Font, FontStyle.Underline)
-                End If
+            If blnUnderLine Or blnBold Then
+                .Font = New Font(.Font, If(blnUnderLine, FontStyle.Underline, FontStyle.Regular) Or If(blnBold, FontStyle.Bold, FontStyle.Regular))
             End If
 
         End With
@@ -478,94 +476,99 @@ Module ModThis
         If iRun > 0 Then Return
         iRun = 1
 
-        Dim ic As Int32
-        Dim iPID As Int32
-        Dim sFileName As String
+        ' The flag is cleared however the start ends, so a failed start does not block the next one.
+        Try
+            Dim ic As Int32
+            Dim iPID As Int32
+            Dim sFileName As String
 
-        Const sTBName As String = "TaxBrowser"
-        If Not sPara.Contains("/convert") Then
-            If sPara.Length > 0 Then My.Computer.Clipboard.SetText(sPara)
+            Const sTBName As String = "TaxBrowser"
+            If Not sPara.Contains("/convert") Then
+                If sPara.Length > 0 Then My.Computer.Clipboard.SetText(sPara)
 
-            iPID = GetProcessIDof(sTBName)
-            If iPID > 0 Then
-                Try
-                    AppActivate(iPID)
-                Catch ex As Exception
+                iPID = GetProcessIDof(sTBName)
+                If iPID > 0 Then
+                    Try
+                        AppActivate(iPID)
+                    Catch ex As Exception
 
-                End Try
-                iRun = 0
-                Return
-            End If
-        End If
-
-        sFileName = GetQFSettings("eTax365", 2)
-
-        Dim ipc As Int32
-        If String.IsNullOrEmpty(sFileName) Then
-            sFileName = "C:\eTax365"
-        Else
-            If Asc(sFileName) > 68 Then
-                sFileName = "C:\eTax365"
-            Else
-                If sFileName.EndsWith(".exe") Then
-                    ipc = sFileName.LastIndexOf("\")
-                    sFileName = sFileName.Substring(0, ipc)
-                End If
-                If sFileName.EndsWith("\Sys") Then
-                    ipc = sFileName.LastIndexOf("\")
-                    sFileName = sFileName.Substring(0, ipc)
-                End If
-
-                With My.Computer.FileSystem
-                    If Not .DirectoryExists(sFileName) Then
-                        sFileName = "C:\eTax365"
-                    End If
-                End With
-
-            End If
-        End If
-        With My.Computer.FileSystem 'check if this folder exists
-            If Not .DirectoryExists(sFileName) Then
-                .CreateDirectory(sFileName)
-            End If
-        End With
-
-        If Not sFileName.EndsWith("\") Then sFileName &= "\"
-
-        'check the file Sys\TaxBrowser.exe in this folder
-        ic = 0
-        Dim sFN As String = sFileName & "Sys\TaxBrowser.exe"
-        If My.Computer.FileSystem.FileExists(sFN) Then ic = 1
-
-        If ic = 0 Then 'may not be OK; check if the new one is already downloaded
-            sFN = sFileName &
-                "eTax365税局专用浏览器.exe"
-            If Not My.Computer.FileSystem.FileExists(sFN) Then
-                Dim iOK As Int16 = 0
-                Try
-                    My.Computer.Network.DownloadFile("https://downloads.example/TaxBrowser0.exe",
-                                                   sFN)
-                    Threading.Thread.Sleep(200)
-                Catch exx As Exception
-                    iOK = -1
-                    MsgBox("Failed to download:" & vbNewLine & exx.Message,
-                        MsgBoxStyle.Critical, sTBName)
-                End Try
-
-                If iOK < 0 Then
+                    End Try
                     iRun = 0
                     Return
                 End If
-                ModADS.Unlock4File(sFN)
             End If
 
-            StartProcess4App(sFN, sPara)
-        Else
-            If ModUpgrade.iCheckedBrowser = 0 Then ModUpgrade.CheckBrowserVersion(sFileName)
-            StartProcess4App(sFN, sPara)
-        End If
+            sFileName = GetQFSettings("eTax365", 2)
 
-        iRun = 0
+            Dim ipc As Int32
+            If String.IsNullOrEmpty(sFileName) Then
+                sFileName = "C:\eTax365"
+            Else
+                If Asc(sFileName) > 68 Then
+                    sFileName = "C:\eTax365"
+                Else
+                    If sFileName.EndsWith(".exe") Then
+                        ipc = sFileName.LastIndexOf("\")
+                        sFileName = sFileName.Substring(0, ipc)
+                    End If
+                    If sFileName.EndsWith("\Sys") Then
+                        ipc = sFileName.LastIndexOf("\")
+                        sFileName = sFileName.Substring(0, ipc)
+                    End If
+
+                    With My.Computer.FileSystem
+                        If Not .DirectoryExists(sFileName) Then
+                            sFileName = "C:\eTax365"
+                        End If
+                    End With
+
+                End If
+            End If
+            With My.Computer.FileSystem 'check if this folder exists
+                If Not .DirectoryExists(sFileName) Then
+                    .CreateDirectory(sFileName)
+                End If
+            End With
+
+            If Not sFileName.EndsWith("\") Then sFileName &= "\"
+
+            'check the file Sys\TaxBrowser.exe in this folder
+            ic = 0
+            Dim sFN As String = sFileName & "Sys\TaxBrowser.exe"
+            If My.Computer.FileSystem.FileExists(sFN) Then ic = 1
+
+            If ic = 0 Then 'may not be OK; check if the new one is already downloaded
+                sFN = sFileName &
+                    "eTax365税局专用浏览器.exe"
+                If Not My.Computer.FileSystem.FileExists(sFN) Then
+                    Dim iOK As Int16 = 0
+                    Try
+                        My.Computer.Network.DownloadFile("https://downloads.example/TaxBrowser0.exe",
+                                                       sFN)
+                        Threading.Thread.Sleep(200)
+                    Catch exx As Exception
+                        iOK = -1
+                        MsgBox("Failed to download:" & vbNewLine & exx.Message,
+                            MsgBoxStyle.Critical, sTBName)
+                    End Try
+
+                    If iOK < 0 Then
+                        iRun = 0
+                        Return
+                    End If
+                    ModADS.Unlock4File(sFN)
+                End If
+
+                StartProcess4App(sFN, sPara)
+            Else
+                If ModUpgrade.iCheckedBrowser = 0 Then ModUpgrade.CheckBrowserVersion(sFileName)
+                StartProcess4App(sFN, sPara)
+            End If
+
+            iRun = 0
+        Finally
+            iRun = 0
+        End Try
     End Sub
     Function StartProcess4App(sFileName As String, Optional sPara As String = "") As Int32
         Dim p As New Process
@@ -589,6 +592,7 @@ Module ModThis
         Threading.Thread.Sleep(1200)
         ipc = p.Id
         If ipc > 1 Then AppActivate(ipc)
+        p.Dispose()
 
         Return 1
     End Function

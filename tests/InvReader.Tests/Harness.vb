@@ -41,6 +41,33 @@ Public Module Harness
         Return sZip
     End Function
 
+    ''' <summary>The sample package with its first page alone (and an empty OFD.xml), packed as an .ofd.</summary>
+    Function PackFirstPage(sSample As String) As String
+        Dim sZip As String = Path.Combine(NewWork(), "page.ofd")
+        Using oZip As ZipArchive = ZipFile.Open(sZip, ZipArchiveMode.Create)
+            oZip.CreateEntry("OFD.xml")
+            oZip.CreateEntryFromFile(Data(sSample & "/Doc_0/Pages/Page_0/Content.xml"), "Doc_0/Pages/Page_0/Content.xml")
+        End Using
+        Return sZip
+    End Function
+
+    ''' <summary>A copy of the sample in a new work folder, with sOld replaced by sNew.</summary>
+    Function Edit(sSample As String, sOld As String, sNew As String) As String
+        Dim sFile As String = Path.Combine(NewWork(), sSample)
+        File.WriteAllText(sFile, File.ReadAllText(Data(sSample)).Replace(sOld, sNew))
+        Return sFile
+    End Function
+
+    ''' <summary>A stream that a zip writer cannot seek, so that it writes each size after the data (a data descriptor).</summary>
+    Public Class Unseekable
+        Inherits MemoryStream
+        Public Overrides ReadOnly Property CanSeek As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+    End Class
+
     ''' <summary>
     ''' Starts the program with its start script in the work folder, run by the Driver beside it,
     ''' and returns what the Driver reported. sEnv holds the Driver's settings as NAME=value.

@@ -1,7 +1,8 @@
+Imports System.IO.Compression
 Imports Inv_Reader
 
 ''' <summary>
-''' The reader windows opened the way Form1.LoadReader opens them, and the file picker.
+''' The reader windows opened the way Form1.LoadReader opens them, the file picker, and the seals unpacked at 安装.
 ''' </summary>
 Public Class ReaderTests
     Private Function Open(oReader As Object, sFile As String) As Watcher
@@ -27,6 +28,8 @@ Public Class ReaderTests
             Assert.Equal({"*信息技术服务*软件维护", "*信息技术服务*技术咨询"}, dtLines.Rows.Cast(Of DataRow).Select(Function(r) r(1)))
             Assert.Equal(300.12, dtLines.Rows(0)(5))
             Assert.Equal("13%", dtLines.Rows(1)(7))
+            ' The file is let go once read.
+            File.Open(sFile, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
         Next
     End Sub
 
@@ -58,8 +61,7 @@ Public Class ReaderTests
 
     <Fact>
     Sub FrmMain_InvoiceOfBarredSeller_GivesMessageAndCloses()
-        Dim sFile As String = Path.Combine(NewWork(), "barred.xml")
-        File.WriteAllText(sFile, File.ReadAllText(Data("invoice.xml")).Replace("91320100MA1XYZ0001", "91310000785635742P"))
+        Dim sFile As String = Edit("invoice.xml", "91320100MA1XYZ0001", "91310000785635742P")
         Assert.Equal({"发票异常，不能正常显示。Error Type 563"}, Open(New FrmMain, sFile).Messages)
     End Sub
 
@@ -119,6 +121,11 @@ Public Class ReaderTests
         Assert.Equal("08:30", CType(Watcher.Field(oAir, "dtFlight"), DataTable).Rows(0)("DepTime"))
         Assert.Equal("1610.00", sTotal)
         Assert.Equal("销售方名称：成都示例航空服务有限公司  ( 税号: 91510100MA6AIR0003 )", oAir.LabelSeller.Text)
+        ' Without the fuel surcharge, the other amounts are still read.
+        oAir = New FrmAir
+        Open(oAir, Edit("air.xml", "<FuelSurcharge>60.00</FuelSurcharge>", ""))
+        Assert.Equal("1500.00", Field(oAir, "sFare"))
+        Assert.Equal("", Field(oAir, "surCharge"))
     End Sub
 
     <Fact>
@@ -143,13 +150,50 @@ Public Class ReaderTests
         Assert.StartsWith("Failed to download:", oWatch.Messages.Single())
         Assert.Equal(0, iRun)
         Assert.True(Directory.Exists(Path.Combine(sWork, "C:\eTax365")))
+        ' A browser that fails to start leaves the next request free to start it.
+        File.WriteAllText(Path.Combine(sWork, "C:\eTax365\Sys\TaxBrowser.exe"), "")
+        Assert.ThrowsAny(Of Exception)(Sub() StartTaxBrowser(""))
+        Assert.Equal(0, iRun)
     End Sub
 
     <Fact>
-    Sub FrmAirAndFrmTransport_FileWithoutLabel_GiveTheirMessage()
-        Dim sFile As String = Path.Combine(NewWork(), "nolabel.xml")
-        File.WriteAllText(sFile, File.ReadAllText(Data("transport.xml")).Replace("<LabelName>普通发票</LabelName>", ""))
+    Sub FrmAirAndFrmTransport_FilesTheyCannotRead_GiveTheirMessage()
+        Dim sFile As String = Edit("transport.xml", "<LabelName>普通发票</LabelName>", "")
         Assert.Equal({"不是规范的航空运输客票电子行程单，无法查看"}, Open(New FrmAir, sFile).Messages)
         Assert.Equal({"不是规范的XML格式数电票文件，无法查看"}, Open(New FrmTransport, sFile).Messages)
+        ' A flight leg without its fare basis, and packages without their form or custom tag.
+        Assert.Equal({"不是规范的航空运输客票电子行程单，无法查看"}, Open(New FrmAir, Edit("air.xml", "<FareBasis>Y</FareBasis>", "")).Messages)
+        Assert.StartsWith("文件格式不符规范，FormObject过少。", Open(New FrmAir, PackFirstPage("air-ofd")).Messages.Single())
+        Assert.Equal({"文件格式有变，无法正常读取"}, Open(New FrmTransport, PackFirstPage("transport-ofd")).Messages)
+    End Sub
+
+    <Fact>
+    Sub Unzip4PNGWithSharpZip_WritesSealsWhoseSizeFollowsTheirData()
+        NewWork()
+        Dim bSeal As Byte() = File.ReadAllBytes(Data("invoice.xml"))
+        Dim oPackage As New Unseekable
+        Using oZip As New ZipArchive(oPackage, ZipArchiveMode.Create, True)
+            Using oEntry As Stream = oZip.CreateEntry("Doc_0/Res/4403.png").Open()
+                oEntry.Write(bSeal, 0, bSeal.Length)
+            End Using
+        End Using
+        File.WriteAllBytes("C:\XML365\taxb.ofd", oPackage.ToArray())
+        sPath4PNG = "seals"
+        Assert.Equal(2, New FrmSharpZip().Unzip4PNGWithSharpZip())
+        Assert.Equal(bSeal, File.ReadAllBytes("seals\4403.png"))
+    End Sub
+
+    <Fact>
+    Sub FrmDwn_LargeDownloadWithoutNetwork_IsReported()
+        NewWork()
+        For Each sFile As String In ("itext.barcodes.dll;itext.bouncy-castle-adapter.dll;itext.bouncy-castle-connector.dll;itext.bouncy-castle-fips-adapter.dll;itext.forms.dll;itext.kernel.dll;itext.layout.dll" &
+                ";itext.commons.dll;itext.pdfa.dll;itext.pdfua.dll;itext.styledxmlparser.dll;itext.svg.dll;Microsoft.Extensions.Logging.dll;Microsoft.Extensions.Logging.Abstractions.dll;Microsoft.Extensions.Options.dll" &
+                ";System.IO.Compression.dll;System.IO.Compression.FileSystem.dll;System.ValueTuple.dll;System.IO.Compression.ZipFile.dll;LICENSE.md;xml2pdf.exe.config").Split(";"c)
+            File.WriteAllText("C:\NORTETEC\Convert\" & sFile, "")
+        Next
+        Using oWatch As New Watcher(), oForm As New FrmDwn
+            GetType(FrmDwn).GetMethod("OK_Button_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oForm, {Nothing, EventArgs.Empty})
+            Assert.Equal({"请确保网络连接通畅，以顺利下载"}, oWatch.Messages)
+        End Using
     End Sub
 End Class
