@@ -169,14 +169,14 @@ Public Class FrmAir
     Private Function Process4File() As Short
         dtFlight = MakeMyTable("T1", -1, "Carrier,Flight,Class,CarDate,DepTime,Basis,ExpDate,Allowance", "@", False, True, ",")
         If sFileFrom.EndsWith(".ofd", StringComparison.OrdinalIgnoreCase) = True Then
-            Dim iRet As Integer = AnaylyzeFile4OFD()
+            Dim iRet As Integer = AnalyzeFile4OFD()
             If iRet < 1 Then
                 Return 0
             End If
         Else
             sPage0 = My.Computer.FileSystem.ReadAllText(sFileFrom)
             ' A file that lacks the XML declaration and does not end in .xml is treated as a zip
-            ' package. A .xml file without the declaration goes straight to Anaylyze4XML, which
+            ' package. A .xml file without the declaration goes straight to Analyze4XML, which
             ' returns 0 for it.
             If sPage0.StartsWith("<?xml version=") = False Then
                 If sFileFrom.EndsWith(".xml", StringComparison.OrdinalIgnoreCase) = False Then
@@ -186,7 +186,7 @@ Public Class FrmAir
                     End If
                 End If
             End If
-            Dim iRet4XML As Integer = Anaylyze4XML()
+            Dim iRet4XML As Integer = Analyze4XML()
             If iRet4XML < 1 Then
                 Return 0
             End If
@@ -220,7 +220,7 @@ Public Class FrmAir
         Dim iEntries As Integer = sZip.Entries.Count
         sPage0 = ""
         ' The first .xml or .XML entry whose text contains the air-ticket label ends the search.
-        ' If none contains it, sPage0 is left holding the last XML entry read, for Anaylyze4XML to
+        ' If none contains it, sPage0 is left holding the last XML entry read, for Analyze4XML to
         ' check by its label. Only these two exact-case extensions are read.
         For Each entry In sZip.Entries
             Dim sEName As String = entry.FullName
@@ -241,7 +241,7 @@ Public Class FrmAir
         End If
         Return 1
     End Function
-    Private Function Anaylyze4XML() As Integer
+    Private Function Analyze4XML() As Integer
         If Not sPage0.StartsWith("<?xml") Then
             Return 0 ' Not xml file
         End If
@@ -461,7 +461,7 @@ Public Class FrmAir
         Me.Text = "bravaLix电子发票阅读器（XML格式）"
         Return 1
     End Function
-    Private Function AnaylyzeFile4OFD() As Integer
+    Private Function AnalyzeFile4OFD() As Integer
         iTypeVer = 0
         If String.IsNullOrEmpty(sFileFrom) Then
             MsgBox("OFD文件名为空", vbCritical)

@@ -43,7 +43,7 @@ Public Class FrmBrowser
     End Property
 
     ''' <summary>
-    ''' 6 selects the lease layout and 20 the construction layout. Anaylyze4XML overwrites this
+    ''' 6 selects the lease layout and 20 the construction layout. Analyze4XML overwrites this
     ''' except for air transport invoices.
     ''' </summary>
     WriteOnly Property Q_Special As Int16
@@ -73,7 +73,7 @@ Public Class FrmBrowser
     ''' </summary>
     Private Sub FrmBrowser_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If iConvert2html > 0 Then
-            If Me.Anaylyze4XML() > 0 Then
+            If Me.Analyze4XML() > 0 Then
                 Me.CompileHTML()
             End If
             If iConvert2html = 2 Then
@@ -501,7 +501,7 @@ Public Class FrmBrowser
         oHTML.Append("</tr>")
         oHTML.AppendLine()
 
-        ' dtLines must already be set, by Q_Lines or by Anaylyze4XML. Columns 1–8 are printed in
+        ' dtLines must already be set, by Q_Lines or by Analyze4XML. Columns 1–8 are printed in
         ' this order: name, spec, unit, quantity, price, amount, rate, tax. Column 0 is not
         ' printed.
         Dim lRows As Int32 = dtLines.Rows.Count
@@ -616,7 +616,7 @@ Public Class FrmBrowser
         oHTML.Append("<td class=""sright""")
         oHTML.Append(">（小写）</td><td colspan=""2""") 'Total
         oHTML.Append(" id=""totsum""")
-        ' A comma means sTotal is already formatted, as Anaylyze4XML leaves it. ButtonVerify_Click
+        ' A comma means sTotal is already formatted, as Analyze4XML leaves it. ButtonVerify_Click
         ' strips the commas in place, so a rebuild after verifying formats the value here.
         If sTotal.Contains(",") Then
             oHTML.Append(">¥ " & HtmlText(sTotal) & "</td></tr></table>")
@@ -782,7 +782,7 @@ Public Class FrmBrowser
     ''' sFileFrom. Returns -1 when LabelName is missing, -2 for the two seller IDs below, and 1
     ''' otherwise. Other required nodes that are missing throw instead of returning.
     ''' </summary>
-    Protected Function Anaylyze4XML(Optional ByVal oDoc As String = "") As Int32
+    Protected Function Analyze4XML(Optional ByVal oDoc As String = "") As Int32
         Dim iStep As Int32 = 1
         If oDoc = "" Then oDoc = My.Computer.FileSystem.ReadAllText(sFileFrom)
         Dim oXMLDoc As New Xml.XmlDocument()

@@ -45,8 +45,8 @@ Public Class FrmMain
                 Return
             End If
         End If
-        ' An .xml or .inv file is read by Anaylyze4XML itself.
-        If Anaylyze4XML(sXML) > 0 Then
+        ' An .xml or .inv file is read by Analyze4XML itself.
+        If Analyze4XML(sXML) > 0 Then
             Q_Base64QR = GetQrCodeWithTax()
             iShown = 1
             MyBase.OnLoad(e)

@@ -66,7 +66,7 @@ Public Class FrmRailway
         ' The comparison ignores case, so ".OFD" takes this branch too.
         If sFileFrom.EndsWith(".ofd", StringComparison.OrdinalIgnoreCase) Then
             'OFD文件解析
-            iR = AnaylyzeFile4OFD()
+            iR = AnalyzeFile4OFD()
             ' A result below 1 means no template was found or the file could not be parsed.
             If iR < 1 Then
                 '找不到模板或者解析不了的
@@ -77,7 +77,7 @@ Public Class FrmRailway
             ' ReadAllText throws if the path is missing or unreadable, and nothing in this method
             ' or in Load catches that.
             sPage0 = My.Computer.FileSystem.ReadAllText(sFileFrom)
-            ' Every branch below falls through to Anaylyze4XML, so any file that does not end in
+            ' Every branch below falls through to Analyze4XML, so any file that does not end in
             ' .ofd is parsed as XML, whatever its header or extension.
             If sPage0.StartsWith("<?xml version=") Then
 
@@ -87,7 +87,7 @@ Public Class FrmRailway
 
             End If
 
-            iR = Anaylyze4XML()
+            iR = Analyze4XML()
             If iR < 1 Then
                 '找不到模板或者解析不了的
                 Return 0
@@ -109,7 +109,7 @@ Public Class FrmRailway
     ''' Fills the invoice fields and the ticket from sPage0. A missing ticket field leaves its value
     ''' empty. Returns -1 when LabelName is missing, 0 for another kind of invoice, and 1 otherwise.
     ''' </summary>
-    Private Function Anaylyze4XML() As Integer
+    Private Function Analyze4XML() As Integer
         Dim xmlDoc1 As New XmlDocument()
         xmlDoc1.InnerXml = sPage0
         Dim sType As String = ""
@@ -187,7 +187,7 @@ Public Class FrmRailway
         Return System.Net.WebUtility.HtmlEncode(Convert.ToString(v))
     End Function
 
-    Private Function AnaylyzeFile4OFD() As Integer
+    Private Function AnalyzeFile4OFD() As Integer
 
     End Function
 

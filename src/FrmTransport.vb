@@ -107,7 +107,7 @@ Public Class FrmTransport
     ''' </summary>
     Private Function Process4File() As Int16
         If sFileFrom.EndsWith(".ofd", StringComparison.OrdinalIgnoreCase) Then
-            If AnaylyzeFile4OFD() < 1 Then
+            If AnalyzeFile4OFD() < 1 Then
                 Return 0
             End If
         Else
@@ -117,7 +117,7 @@ Public Class FrmTransport
                     Return 0
                 End If
             End If
-            If Anaylyze4XML() < 1 Then
+            If Analyze4XML() < 1 Then
                 Return 0
             End If
         End If
@@ -183,7 +183,7 @@ Public Class FrmTransport
 
     End Function
 
-    Private Function Anaylyze4XML() As Integer
+    Private Function Analyze4XML() As Integer
 
         ' Only text starting with an XML declaration is parsed. Anything else returns 0 with no
         ' message.
@@ -357,7 +357,7 @@ Public Class FrmTransport
 
     End Function
 
-    Private Function AnaylyzeFile4OFD() As Integer
+    Private Function AnalyzeFile4OFD() As Integer
         '获取内容
         '自定义标签：.\Doc_0\Tags\CustomTag.xml，发票代码，号码，日期，含责任人
 
