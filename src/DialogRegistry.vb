@@ -272,7 +272,7 @@ Public Class DialogRegistry
                 Key.CreateSubKey("OpenWithProgids").SetValue(sDocumentType, binValue, RegistryValueKind.Binary)
                 iStep = 18
             Catch ex As Exception
-                MsgBox("Failed to associate file extention " & sExt & " to this application." & vbCrLf & vbCrLf & ex.Message, 64 + 0, "不能建立文件关联")
+                MsgBox("Failed to associate file extention " & sExt & " to this application." & vbCrLf & vbCrLf & ex.Message, vbInformation, "不能建立文件关联")
             End Try
             If iStep < 16 Then
                 Return iStep
@@ -339,7 +339,7 @@ Public Class DialogRegistry
             iStep = 11
         Catch ex As Exception
             ' The message assumes any failure here is a rights problem.
-            MsgBox("需要以管理员身份运行这个程序.", 64 + 0, "Step 11")
+            MsgBox("需要以管理员身份运行这个程序.", vbInformation, "Step 11")
         End Try
         If 0 = iStep Then
             Return 0
@@ -369,7 +369,7 @@ Public Class DialogRegistry
                     Key.CreateSubKey("OpenWithProgids").SetValue(sDocumentType, binValue, RegistryValueKind.None)
                     iStep = 18
                 Catch ex As Exception
-                    MsgBox("Failed to associate file extention .ofd to this application." & vbCrLf & vbCrLf & ex.Message, 64 + 0, "不能建立文件关联")
+                    MsgBox("Failed to associate file extention .ofd to this application." & vbCrLf & vbCrLf & ex.Message, vbInformation, "不能建立文件关联")
                 End Try
                 If iStep < 16 Then
                     Return iStep
@@ -420,7 +420,7 @@ Public Class DialogRegistry
             key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sSubentry, False)
             iStep = 1
         Catch ex As Exception
-            MsgBox("需要以管理员身份运行这个程序.", 64 + 0, "Step 1")
+            MsgBox("需要以管理员身份运行这个程序.", vbInformation, "Step 1")
         End Try
         If 0 = iStep Then
             Return 0
@@ -432,7 +432,7 @@ Public Class DialogRegistry
             Catch ex As Exception
             End Try
             If iStep < 2 Then
-                MsgBox("无法注册，需要以管理员身份运行", 16 + 0, "Step 2")
+                MsgBox("无法注册，需要以管理员身份运行", vbCritical, "Step 2")
                 Return 0
             End If
 
@@ -453,7 +453,7 @@ Public Class DialogRegistry
                 skey.SetValue(".xml", "") ' version 1.0.0.3
             Catch ex As Exception
                 If iStep < 6 Then
-                    MsgBox("需要以管理员身份运行这个程序." & vbCrLf & vbCrLf & ex.Message, 64 + 0, "Step 3")
+                    MsgBox("需要以管理员身份运行这个程序." & vbCrLf & vbCrLf & ex.Message, vbInformation, "Step 3")
                 End If
             End Try
             If iStep < 6 Then
@@ -468,7 +468,7 @@ Public Class DialogRegistry
                     key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sSubentry, True)
                     iStep = 5
                 Catch ex As Exception
-                    MsgBox("需要以管理员身份运行这个程序." & vbCrLf & vbCrLf & ex.Message, 64 + 0, "Step 5")
+                    MsgBox("需要以管理员身份运行这个程序." & vbCrLf & vbCrLf & ex.Message, vbInformation, "Step 5")
                 End Try
                 If iStep < 5 Then
                     Return 0
@@ -519,7 +519,7 @@ Public Class DialogRegistry
                     iStep = 10
                     key.Close()
                 Catch ex As Exception
-                    MsgBox("Failed to register this application for ofd file" & vbCrLf & vbCrLf & ex.Message, 64 + 0, "shell open")
+                    MsgBox("Failed to register this application for ofd file" & vbCrLf & vbCrLf & ex.Message, vbInformation, "shell open")
                 End Try
             End If
         End If

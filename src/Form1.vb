@@ -53,9 +53,9 @@ Public Class Form1
 
         Dim sAppData As String = Environment.CommandLine
 
-        If sAppData.Contains(Chr(10)) Then sAppData = sAppData.Replace(Chr(10), "")
-        If sAppData.Contains(Chr(13)) Then sAppData = sAppData.Replace(Chr(13), "")
-        If sAppData.Contains(Chr(34)) Then sAppData = sAppData.Replace(Chr(34), "")
+        If sAppData.Contains(vbLf) Then sAppData = sAppData.Replace(vbLf, "")
+        If sAppData.Contains(vbCr) Then sAppData = sAppData.Replace(vbCr, "")
+        If sAppData.Contains(ControlChars.Quote) Then sAppData = sAppData.Replace(ControlChars.Quote, "")
         Dim sFileName As String = ""
 
         iPos = sAppData.IndexOf(".exe ")
@@ -68,8 +68,8 @@ Public Class Form1
                 iPos = sAppData.IndexOf(".exe")
                 If iPos > 0 Then
                     sAppData = sAppData.Substring(iPos + 5).Trim
-                    If sAppData.Contains(Chr(10)) Then sAppData = sAppData.Replace(Chr(10), "")
-                    If sAppData.Contains(Chr(13)) Then sAppData = sAppData.Replace(Chr(13), "")
+                    If sAppData.Contains(vbLf) Then sAppData = sAppData.Replace(vbLf, "")
+                    If sAppData.Contains(vbCr) Then sAppData = sAppData.Replace(vbCr, "")
                     If sAppData.Length > 6 Then
                         sFileName = sAppData
                     End If

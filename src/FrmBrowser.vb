@@ -798,7 +798,7 @@ Public Class FrmBrowser
             iStep = 0
         End Try
         If iStep = 0 Then
-            MsgBox("不是规范的电子发票文件，无法查看", 0 + 64)
+            MsgBox("不是规范的电子发票文件，无法查看", vbInformation)
             Return -1
         End If
         If sType.Contains("铁路") Then
@@ -830,12 +830,12 @@ Public Class FrmBrowser
 
         If sVID.EndsWith("742P") Then
             If sVID = "91310000785635742P" Then
-                MsgBox("发票异常，不能正常显示。Error Type 563", 0 + 64, "Abnormal company")
+                MsgBox("发票异常，不能正常显示。Error Type 563", vbInformation, "Abnormal company")
                 Return -2
             End If
         ElseIf sVID.EndsWith("562C") Then
             If sVID = "91310000763028562C" Then
-                MsgBox("发票异常，不能正常显示。Error Type 563", 0 + 64, "Abnormal company")
+                MsgBox("发票异常，不能正常显示。Error Type 563", vbInformation, "Abnormal company")
                 Return -2
             End If
         End If

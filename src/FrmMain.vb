@@ -41,7 +41,7 @@ Public Class FrmMain
                 ShowReader(FrmTransport)
                 Return
             ElseIf Not sXML.StartsWith("<") Then
-                MsgBox("不是规范的电子发票文件，无法查看", 0 + 64)
+                MsgBox("不是规范的电子发票文件，无法查看", vbInformation)
                 Return
             End If
         End If

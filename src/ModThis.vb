@@ -296,7 +296,7 @@ Module ModThis
     Function SetContextMenuItems(ByRef ContextMenu1 As ContextMenuStrip, sItemList As String, Optional sChar4Split As String = "") As Int32
         If sItemList.Length < 1 Then Return -1
 
-        If String.IsNullOrEmpty(sChar4Split) Then sChar4Split = ChrW(9)
+        If String.IsNullOrEmpty(sChar4Split) Then sChar4Split = vbTab
 
         Dim sArray() As String = sItemList.Split(CChar(sChar4Split))
         Dim i, iLastItem As Int32
