@@ -20,7 +20,7 @@ Public Class DialogMail
     ''' less keeps the designer subject.
     ''' </summary>
     Public iJob As Integer = 0
-    Private Sub Dialog1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub DialogMail_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         With Label4
             AddHandler .MouseEnter, AddressOf Label_MouseEnter
             AddHandler .MouseLeave, AddressOf Label_MouseLeave

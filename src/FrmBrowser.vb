@@ -115,7 +115,7 @@ Public Class FrmBrowser
         WebBrowser1.AllowWebBrowserDrop = False
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtonClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Me.Close()
     End Sub
 
@@ -712,7 +712,7 @@ Public Class FrmBrowser
         End If
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtonPageSetup_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         WebBrowser1.ShowPageSetupDialog()
     End Sub
 
@@ -741,10 +741,7 @@ Public Class FrmBrowser
         If iLoaded < 0 Then Me.Close()
     End Sub
 
-    ''' <summary>
-    ''' Wired to Button2 (打印预览) through its Handles clause.
-    ''' </summary>
-    Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button2.Click
+    Private Sub ButtonPreview_Click(sender As Object, e As EventArgs) Handles Button2.Click
         WebBrowser1.ShowPrintPreviewDialog()
     End Sub
 

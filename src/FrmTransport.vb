@@ -31,7 +31,7 @@ Public Class FrmTransport
     Dim station0 As String = "", station1 As String = ""
     Dim sTaxRate As String = "", sTravelDate As String = "", sVehicle As String = ""
 
-    Private Sub Button2_Click_1(sender As Object, e As EventArgs) Handles Button2.Click
+    Private Sub ButtonVerify_Click(sender As Object, e As EventArgs) Handles Button2.Click
         ' The check string is "inv-veri:;number;yyyyMMdd;total". The date loses its dashes and the
         ' total loses separators, and sTotal itself is changed.
         Dim strDate As String = sKPRQ.Replace("-", "")
@@ -60,7 +60,7 @@ Public Class FrmTransport
         WebBrowser1.ShowPageSetupDialog()
     End Sub
 
-    Private Sub Button2_Click(sender As Object, e As EventArgs)
+    Private Sub ButtonClose_Click(sender As Object, e As EventArgs)
         Me.Close()
     End Sub
 
