@@ -7,7 +7,6 @@ Imports System.IO.Compression
 Imports System.Drawing.Imaging
 Imports System.Text
 Imports System.Threading
-Imports System.Windows.Forms.VisualStyles.VisualStyleElement
 
 Public Class FrmAir
     Dim sFileFrom As String = ""

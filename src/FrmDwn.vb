@@ -1,5 +1,4 @@
 Imports System
-Imports System.Object
 Imports System.IO
 Imports System.Net
 Imports System.ComponentModel

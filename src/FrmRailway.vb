@@ -1,10 +1,9 @@
 Imports System.Drawing.Printing
 Imports System.Text
-Imports System.Windows.Forms.VisualStyles.VisualStyleElement.TextBox
 Imports System.Xml
 Imports System.Xml.Serialization
 
-Imports zxing
+Imports ZXing
 
 
 ''' <summary>
