@@ -249,9 +249,7 @@ Public Class DialogRegistry
         End If
     End Function
 
-    '3
     'Inv.Document is for inv and xml file i.e Invoice Document file
-    '7
     Private Function Try2OpenWithProgID(ByVal sExt As Object) As Short
         ' Adds Inv.Document to the extension's FileExts OpenWithProgids. The key is opened
         ' read-only and reopened writable only when a write is needed. It returns 15, 16, 17 or 18
@@ -403,9 +401,6 @@ Public Class DialogRegistry
 
     '
     'Create registry under [HKEY_CLASSES_ROOT]
-    '13        
-    '14
-    '15
     'This Function is necessary when Windows Defender SmartScreen is On for release version based on our experiences with upperate vesion
     Private Function RegisterThisApplication0() As Short
         ' Creates HKEY_CLASSES_ROOT\Applications\<sAppName> with FriendlyAppName, SupportedTypes
@@ -414,7 +409,6 @@ Public Class DialogRegistry
         Dim iStep As Short = 0
         Dim sSubentry As String = "Applications\" & sAppName
 
-        '1
         Dim key As RegistryKey
         Try
             key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sSubentry, False)
@@ -425,7 +419,6 @@ Public Class DialogRegistry
         If 0 = iStep Then
             Return 0
         ElseIf key Is Nothing Then
-            '2
             Try
                 key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("Applications", True)
                 iStep = 2
@@ -436,15 +429,12 @@ Public Class DialogRegistry
                 Return 0
             End If
 
-            '3-4
-
             Try
                 key.CreateSubKey(sAppName).SetValue("FriendlyAppName", "OFD全电发票阅读器")
                 key.Close()
                 System.Threading.Thread.Sleep(200)
                 key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sSubentry, True)
                 iStep = 6
-                '5-6
                 Dim skey As RegistryKey
                 ' SupportedTypes holds bare extension names with empty values.
                 skey = key.CreateSubKey("SupportedTypes")
@@ -461,10 +451,8 @@ Public Class DialogRegistry
             End If
         Else
 
-            '7
             If key.OpenSubKey("SupportedTypes") Is Nothing Then
                 Try
-                    '7-8
                     key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sSubentry, True)
                     iStep = 5
                 Catch ex As Exception
@@ -489,10 +477,8 @@ Public Class DialogRegistry
         End If
 
         If key.OpenSubKey("shell\open\command") Is Nothing Then
-            '10
             If 5 = iStep Then
                 Try
-                    '11
                     key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sSubentry, True)
                     iStep = 6
                 Catch ex As Exception
@@ -508,7 +494,6 @@ Public Class DialogRegistry
             Catch ex As Exception
             End Try
         Else
-            '9
             If CStr(key.OpenSubKey("shell\open\command").GetValue("", "")).Contains("""" & sPath4App & "\" & sAppName & """") Then 'sAppName by defult and contain directory
                 iStep = 10
             End If

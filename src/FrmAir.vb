@@ -268,7 +268,6 @@ Public Class FrmAir
             Return 0
         End If
         sInvType = "电子发票（" & sType & ")"
-        ' ====  2
         iOK = 2
         Dim mytag1 As System.Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/TaxSupervisionInfo")
         sInvNo = mytag1.Item("InvoiceNumber").InnerText
