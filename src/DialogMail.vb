@@ -46,15 +46,15 @@ Public Class DialogMail
 
     Private Sub Label_MouseEnter(sender As Object, e As EventArgs)
         ' Only Label4, Label5 and Label6 are wired to this handler, so the cast always succeeds.
-        Dim thisLable As Label = DirectCast(sender, Label)
+        Dim thisLabel As Label = DirectCast(sender, Label)
 
-        thisLable.Font = New System.Drawing.Font(thisLable.Font, FontStyle.Underline)
+        thisLabel.Font = New System.Drawing.Font(thisLabel.Font, FontStyle.Underline)
     End Sub
 
     Private Sub Label_MouseLeave(sender As Object, e As EventArgs)
-        Dim thisLable As Label = DirectCast(sender, Label)
+        Dim thisLabel As Label = DirectCast(sender, Label)
 
-        thisLable.Font = New System.Drawing.Font(thisLable.Font, FontStyle.Regular)
+        thisLabel.Font = New System.Drawing.Font(thisLabel.Font, FontStyle.Regular)
     End Sub
 
     Private Sub Label4_Click(sender As Object, e As EventArgs) Handles Label4.Click

@@ -206,9 +206,9 @@ Public Class FrmAir
             MsgBox("文件名为空", vbCritical)
             Return -1
         End If
-        Dim sZip As ZipArchive
+        Dim oZip As ZipArchive
         Try
-            sZip = ZipFile.OpenRead(sFileFrom)
+            oZip = ZipFile.OpenRead(sFileFrom)
             iTypeVer = 1
         Catch ex As Exception
         End Try
@@ -216,12 +216,12 @@ Public Class FrmAir
             MsgBox("文件格式不规范，无法正常读取" & vbCrLf & vbCrLf & sFileFrom, vbCritical)
             Return 0
         End If
-        Dim iEntries As Integer = sZip.Entries.Count
+        Dim iEntries As Integer = oZip.Entries.Count
         sPage0 = ""
         ' The first .xml or .XML entry whose text contains the air-ticket label ends the search.
         ' If none contains it, sPage0 is left holding the last XML entry read, for Analyze4XML to
         ' check by its label. Only these two exact-case extensions are read.
-        For Each entry In sZip.Entries
+        For Each entry In oZip.Entries
             Dim sEName As String = entry.FullName
             If sEName.EndsWith(".xml") Then
                 sPage0 = New System.IO.StreamReader(entry.Open, True).ReadToEnd
@@ -233,7 +233,7 @@ Public Class FrmAir
             End If
             sEName = Nothing
         Next
-        sZip.Dispose()
+        oZip.Dispose()
         If String.IsNullOrEmpty(sPage0) Then
             MsgBox("并非有效的航空运输客票电子行程单: Error Type 1" & vbCrLf & sFileFrom, vbCritical)
             Return -1
@@ -247,11 +247,11 @@ Public Class FrmAir
         Dim xmlDoc1 As New System.Xml.XmlDocument()
         xmlDoc1.InnerXml = sPage0
         Dim iOK As Integer = 1
-        Dim mytag As System.Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/Header/InherentLabel/GeneralOrSpecialVAT")
+        Dim myLabel As System.Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/Header/InherentLabel/GeneralOrSpecialVAT")
 
         Dim sType As String = ""
         Try
-            sType = mytag.Item("LabelName").InnerText
+            sType = myLabel.Item("LabelName").InnerText
         Catch ex As Exception
             iOK = 0
         End Try
@@ -269,21 +269,21 @@ Public Class FrmAir
         End If
         sInvType = "电子发票（" & sType & ")"
         iOK = 2
-        Dim mytag1 As System.Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/TaxSupervisionInfo")
-        sInvNo = mytag1.Item("InvoiceNumber").InnerText
-        sKPRQ = mytag1.Item("IssueTime").InnerText
+        Dim myTaxInfo As System.Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/TaxSupervisionInfo")
+        sInvNo = myTaxInfo.Item("InvoiceNumber").InnerText
+        sKPRQ = myTaxInfo.Item("IssueTime").InnerText
         ' Only the date part of IssueTime is kept, so "2024-05-01 10:20:30" becomes "2024-05-01".
         If sKPRQ.Length > 10 Then
             sKPRQ = sKPRQ.Substring(0, 10)
         End If
         iOK = 3
-        Dim mytag11 As System.Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/EInvoiceData/BuyerInformation")
+        Dim myBuyer As System.Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/EInvoiceData/BuyerInformation")
         Try
-            sTaxID = mytag11.Item("BuyerIdNum").InnerText
+            sTaxID = myBuyer.Item("BuyerIdNum").InnerText
         Catch ex As Exception
             sTaxID = ""
         End Try
-        sBuyer = mytag11.Item("BuyerName").InnerText
+        sBuyer = myBuyer.Item("BuyerName").InnerText
         ''==============
         Dim sSellerTaxID As String = ""
         Dim mySeller As System.Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/EInvoiceData/SellerInformation")
@@ -304,7 +304,7 @@ Public Class FrmAir
                 sRegID = sSellerTaxID.Substring(2, 2)
             End If
         End If
-        sBureau = mytag1.Item("TaxBureauName").InnerText
+        sBureau = myTaxInfo.Item("TaxBureauName").InnerText
         ' For these region codes, the two-digit code becomes a four-digit one when the bureau name
         ' contains the listed city, which selects a different logo file.
         Select Case sRegID
@@ -321,18 +321,18 @@ Public Class FrmAir
         End Select
         ''==============
         ' Format 4 amount
-        Dim iTotalAmount As Double = 0.0, iTotalTax As Double = 0.0
-        Dim mytag13 As System.Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/EInvoiceData/BasicInformation")
-        sAmt = mytag13.Item("TotalAmWithoutTax").InnerText
+        Dim fTotalAmount As Double = 0.0, fTotalTax As Double = 0.0
+        Dim myBasic As System.Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/EInvoiceData/BasicInformation")
+        sAmt = myBasic.Item("TotalAmWithoutTax").InnerText
         If IsNumeric(sAmt) Then
-            iTotalAmount = CDbl(sAmt)
+            fTotalAmount = CDbl(sAmt)
         End If
-        sTotTax = mytag13.Item("TotalTaxAm").InnerText
+        sTotTax = myBasic.Item("TotalTaxAm").InnerText
         If IsNumeric(sTotTax) Then
-            iTotalTax = CDbl(sTotTax)
+            fTotalTax = CDbl(sTotTax)
         End If
-        sTotal = mytag13.Item("TotalTax-includedAmount").InnerText
-        sDrawer = mytag13.Item("Drawer").InnerText
+        sTotal = myBasic.Item("TotalTax-includedAmount").InnerText
+        sDrawer = myBasic.Item("Drawer").InnerText
 
         Dim myTaxRate As System.Xml.XmlNode
         Dim myTaxRateList As System.Xml.XmlNodeList = xmlDoc1.SelectNodes("EInvoice/EInvoiceData/IssuItemInformation")
@@ -345,18 +345,18 @@ Public Class FrmAir
             End If
         Next
 
-        Dim sTicket As Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/EInvoiceData/SpecificInformation/ItineraryReceiptOfE-TicketForAirTransportation")
+        Dim oTicket As Xml.XmlNode = xmlDoc1.SelectSingleNode("EInvoice/EInvoiceData/SpecificInformation/ItineraryReceiptOfE-TicketForAirTransportation")
         ' Returns 0 without a message box, so the form opens with nothing shown.
-        If sTicket Is Nothing Then
+        If oTicket Is Nothing Then
             Return 0 ' No Entity, can't be accepted
-        ElseIf sTicket.HasChildNodes = False Then
+        ElseIf oTicket.HasChildNodes = False Then
             Return 0
         End If
         ' A missing node ends this block at that point, and the fields after it keep their earlier
         ' values.
         Try
-            sPassenger = sTicket.SelectSingleNode("NameOfPassenger").InnerText
-            Dim sIDNO As String = sTicket.SelectSingleNode("PassengerIdentificationNumber").InnerText
+            sPassenger = oTicket.SelectSingleNode("NameOfPassenger").InnerText
+            Dim sIDNO As String = oTicket.SelectSingleNode("PassengerIdentificationNumber").InnerText
             ' IDs longer than 14 characters keep the first 6 characters and everything from
             ' position 14, with 8 stars between; an 18-character ID shows 10 characters. Shorter
             ' IDs are prefixed with the certificate type and keep only the first character and
@@ -364,38 +364,38 @@ Public Class FrmAir
             If sIDNO.Length > 14 Then
                 sPassID = sIDNO.Substring(0, 6) & "********" & sIDNO.Substring(14)
             Else
-                Dim sIDType As String = sTicket.SelectSingleNode("TypeOfPassengerCertificate").InnerText
+                Dim sIDType As String = oTicket.SelectSingleNode("TypeOfPassengerCertificate").InnerText
                 sPassID = sIDType & " " & sIDNO.Substring(0, 1) & "****" & sIDNO.Substring(5)
             End If
-            station0 = sTicket.SelectSingleNode("DepartureStation").InnerText
-            station1 = sTicket.SelectSingleNode("FirstDestinationStation").InnerText
-            sTicketNo = sTicket.SelectSingleNode("ETicketNumber").InnerText
-            sInsurance = sTicket.SelectSingleNode("Insurance").InnerText
-            sDomestic = sTicket.SelectSingleNode("MarkingOfDomesticOrInternational").InnerText
-            sIssueStatus = sTicket.SelectSingleNode("IssuingStatus").InnerText
+            station0 = oTicket.SelectSingleNode("DepartureStation").InnerText
+            station1 = oTicket.SelectSingleNode("FirstDestinationStation").InnerText
+            sTicketNo = oTicket.SelectSingleNode("ETicketNumber").InnerText
+            sInsurance = oTicket.SelectSingleNode("Insurance").InnerText
+            sDomestic = oTicket.SelectSingleNode("MarkingOfDomesticOrInternational").InnerText
+            sIssueStatus = oTicket.SelectSingleNode("IssuingStatus").InnerText
         Catch ex As Exception
         End Try
         ' Kept apart from the block above, so a failure there does not stop these amounts from
         ' being read. A missing amount node leaves that amount empty.
         Try
-            surCharge = If(sTicket.SelectSingleNode("FuelSurcharge")?.InnerText, "")
-            sFund = If(sTicket.SelectSingleNode("CivilAviationDevelopmentFund")?.InnerText, "")
-            sFare = If(sTicket.SelectSingleNode("Fare")?.InnerText, "")
+            surCharge = If(oTicket.SelectSingleNode("FuelSurcharge")?.InnerText, "")
+            sFund = If(oTicket.SelectSingleNode("CivilAviationDevelopmentFund")?.InnerText, "")
+            sFare = If(oTicket.SelectSingleNode("Fare")?.InnerText, "")
         Catch ex As Exception
 
         End Try
         Try
-            sComment = sTicket.SelectSingleNode("Endorsements").InnerText
+            sComment = oTicket.SelectSingleNode("Endorsements").InnerText
         Catch ex As Exception
             sComment = ""
         End Try
         Try
-            station2 = sTicket.SelectSingleNode("SecondDestinationStation").InnerText
+            station2 = oTicket.SelectSingleNode("SecondDestinationStation").InnerText
         Catch ex As Exception
             station2 = ""
         End Try
 
-        Dim myFlightList As System.Xml.XmlNodeList = sTicket.SelectNodes("ItineraryDetailInformation")
+        Dim myFlightList As System.Xml.XmlNodeList = oTicket.SelectNodes("ItineraryDetailInformation")
         Dim sCarDate As String = "", sExpire As String = "", sAllowance As String = "20K"
         Dim iSN As Integer = 0
         ' A leg is added only when all seven nodes below exist. A missing ExpirationDate alone
@@ -432,7 +432,7 @@ Public Class FrmAir
         ' issue date without dashes. For example, 1000 and 90 on 2024-05-01 give
         ' "01,61,,<number>,1090.00,20240501,,10A1". Only the XML path builds a QR; the OFD path
         ' uses the image found in the file.
-        sGraphCode = "01,61,," & sInvNo & "," & Format(iTotalAmount + iTotalTax, "0.00") & "," & sKPRQ.Replace("-", "") & ",,10A1"
+        sGraphCode = "01,61,," & sInvNo & "," & Format(fTotalAmount + fTotalTax, "0.00") & "," & sKPRQ.Replace("-", "") & ",,10A1"
         Dim myWriter As New ZXing.BarcodeWriter
         myWriter.Format = ZXing.BarcodeFormat.QR_CODE
         Dim cooption As ZXing.Common.EncodingOptions = myWriter.Options
@@ -465,9 +465,9 @@ Public Class FrmAir
             MsgBox("OFD文件名为空", vbCritical)
             Return -1
         End If
-        Dim sZip As ZipArchive
+        Dim oZip As ZipArchive
         Try
-            sZip = ZipFile.OpenRead(sFileFrom)
+            oZip = ZipFile.OpenRead(sFileFrom)
             iTypeVer = 1
         Catch ex As Exception
         End Try
@@ -481,11 +481,11 @@ Public Class FrmAir
         Dim iCounter As Integer = 0
         ' A package with a single entry cannot hold both page and form. It goes straight to the
         ' empty-page check below and is rejected there.
-        If sZip.Entries.Count = 1 Then
+        If oZip.Entries.Count = 1 Then
             GoTo FOut
         End If
 
-        For Each entry In sZip.Entries
+        For Each entry In oZip.Entries
             Dim sEName As String = entry.FullName
             ' Images are told apart by shape alone. A width/height ratio between 1.3 and 1.7 is
             ' taken as the stamp, and one between 0.9 and 1.1 as the QR code. A 200×140 image
@@ -523,7 +523,7 @@ NextFile:
             sEName = Nothing
         Next
 FOut:
-        sZip.Dispose()
+        oZip.Dispose()
         If String.IsNullOrEmpty(sPage0) Then
             MsgBox("并非有效的航空运输电子客票文件: Error Type 1" & vbCrLf & sFileFrom, vbCritical)
             Return -1
@@ -535,14 +535,14 @@ FOut:
         ' Cleared here so that a layout without a BuyerTaxID field shows an empty ID.
         sTaxID = "" ' reset to null
 
-        Dim xmlDoc101 As New Xml.XmlDocument()
-        xmlDoc101.InnerXml = sPage0
-        Dim nMgr1 As Xml.XmlNamespaceManager = New Xml.XmlNamespaceManager(xmlDoc101.NameTable)
+        Dim xmlDocPage As New Xml.XmlDocument()
+        xmlDocPage.InnerXml = sPage0
+        Dim nMgr1 As Xml.XmlNamespaceManager = New Xml.XmlNamespaceManager(xmlDocPage.NameTable)
         Dim nMgrn As String = "http://www.ofdspec.org/2016"
         nMgr1.AddNamespace("ofd", nMgrn)
         iCounter = 0
         ' 逐个读取发票信息
-        Dim myINs As Xml.XmlNodeList = xmlDoc101.SelectNodes("ofd:Page/ofd:Content/ofd:Layer/ofd:TextObject", nMgr1)
+        Dim myINs As Xml.XmlNodeList = xmlDocPage.SelectNodes("ofd:Page/ofd:Content/ofd:Layer/ofd:TextObject", nMgr1)
         If myINs Is Nothing Then
             MsgBox("文件格式不符规范，Content页面没有发现TextObject。请反馈此错误" & vbCrLf & sFileFrom, vbCritical)
             Return -1
@@ -1324,7 +1324,7 @@ NextIT2:
             shtm2.Append("<td class=""fmiddle""" & ">" & HtmlText(dv_Flights.Item(1)("Allowance")) & "</td>")
             shtm2.AppendLine()
         Else
-            For sL As Integer = 1 To 9
+            For iCell As Integer = 1 To 9
                 shtm2.Append("<td class=""fblank1""></td>")
                 shtm2.AppendLine()
             Next
@@ -1340,7 +1340,7 @@ NextIT2:
             shtm2.Append(">至：</td>")
         End If
         shtm2.AppendLine()
-        For sL As Integer = 1 To 9
+        For iCell As Integer = 1 To 9
             shtm2.Append("<td class=""fblank1""></td>")
             shtm2.AppendLine()
         Next
@@ -1350,7 +1350,7 @@ NextIT2:
         shtm2.Append("<tr height=""40""" & "><td class=""sys1""")
         shtm2.Append(">至：</td>")
         shtm2.AppendLine()
-        For sL As Integer = 1 To 9
+        For iCell As Integer = 1 To 9
             shtm2.Append("<td class=""fblank1""></td>")
             shtm2.AppendLine()
         Next
@@ -1412,14 +1412,14 @@ NextIT2:
         End If
         shtm2.AppendLine()
         shtm2.Append("<td class=""number""")
-        Dim iPos As Integer
+        Dim iRate As Integer
         ' A rate containing "%" is shown as it is. One starting with "0." is scaled by 100 and
         ' rounded, so "0.09" shows 9%. Any other value, including an empty one, shows 9%.
         If sTaxRate.Contains("%") Then
             shtm2.Append(">" & HtmlText(sTaxRate) & "</td>")
         ElseIf sTaxRate.StartsWith("0.") Then
-            iPos = sTaxRate * 100
-            shtm2.Append(">" & iPos.ToString & "%</td>")
+            iRate = sTaxRate * 100
+            shtm2.Append(">" & iRate.ToString & "%</td>")
         Else
             shtm2.Append(">9%</td>")
         End If

@@ -779,13 +779,13 @@ Public Class FrmBrowser
     ''' sFileFrom. Returns -1 when LabelName is missing, -2 for the two seller IDs below, and 1
     ''' otherwise. Other required nodes that are missing throw instead of returning.
     ''' </summary>
-    Protected Function Analyze4XML(Optional ByVal oDoc As String = "") As Int32
+    Protected Function Analyze4XML(Optional ByVal sDoc As String = "") As Int32
         Dim iStep As Int32 = 1
-        If oDoc = "" Then oDoc = My.Computer.FileSystem.ReadAllText(sFileFrom)
+        If sDoc = "" Then sDoc = My.Computer.FileSystem.ReadAllText(sFileFrom)
         Dim oXMLDoc As New Xml.XmlDocument()
         ' With no resolver, the parser does not fetch DTDs or entities the document references.
         oXMLDoc.XmlResolver = Nothing
-        oXMLDoc.InnerXml = oDoc
+        oXMLDoc.InnerXml = sDoc
         iStep = 1
         Dim ohead As Xml.XmlNode = oXMLDoc.SelectSingleNode("EInvoice/Header/InherentLabel/GeneralOrSpecialVAT")
         Dim sType As String = ""
@@ -868,14 +868,14 @@ Public Class FrmBrowser
         ' 0, iPos2 is 5 and sItemName is "建筑服务". With fewer than two characters after the second
         ' asterisk, sItemName stays empty. With no item nodes, Item(0) is Nothing and this line
         ' throws.
-        Dim sItemName As String = "", sItems As String = oItems.Item(0)("ItemName").InnerText, sLen As Int32 = sItems.Length
+        Dim sItemName As String = "", sItems As String = oItems.Item(0)("ItemName").InnerText, iLen As Int32 = sItems.Length
         Dim iPos As Int32 = sItems.IndexOf("*")
         If iPos < 0 Then
             sItemName = sItems
         Else
             Dim iPos2 As Int32 = sItems.IndexOf("*", iPos + 2)
             If iPos2 > 0 Then
-                If iPos2 + 2 < sLen Then
+                If iPos2 + 2 < iLen Then
                     sItemName = sItems.Substring(iPos + 1, iPos2 - iPos - 1)
                 End If
             Else
@@ -998,8 +998,8 @@ Public Class FrmBrowser
                 ' above 0, so ".5" is left as it is.
                 iPos = sPrice.LastIndexOf(".")
                 If iPos > 0 Then
-                    sLen = sPrice.Length
-                    If sLen - iPos > 3 Then
+                    iLen = sPrice.Length
+                    If iLen - iPos > 3 Then
                         sPrice = sPrice.Substring(0, iPos + 3)
                     End If
                 End If

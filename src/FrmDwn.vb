@@ -144,7 +144,7 @@ Public Class FrmDwn
         If My.Computer.FileSystem.FileExists(tempFile) Then iTry = 1
         Dim bBuf(2560) As Byte
         Dim nRead As Integer = 0
-        Dim uu As New Uri(sUrl)
+        Dim oUri As New Uri(sUrl)
         If iTry > 0 Then
             Dim fi As FileStream = File.OpenRead(tempFile)
             Dim nPos As Integer = fi.Length
@@ -158,7 +158,7 @@ Public Class FrmDwn
             End If
 
             Dim fs As FileStream = File.OpenWrite(tempFile)
-            Dim req As HttpWebRequest = HttpWebRequest.Create(uu)
+            Dim req As HttpWebRequest = HttpWebRequest.Create(oUri)
             req.AddRange(nPos)
             Dim response As HttpWebResponse
             Try
@@ -197,7 +197,7 @@ Public Class FrmDwn
 
         Else
             Dim fs As FileStream = File.Create(tempFile)
-            Dim req As HttpWebRequest = HttpWebRequest.Create(uu)
+            Dim req As HttpWebRequest = HttpWebRequest.Create(oUri)
             Dim response As HttpWebResponse
             Try
                 response = req.GetResponse()

@@ -33,16 +33,16 @@ Public Class FrmSharpZip
                 ' The match is case-sensitive, and only the first matching entry is read.
                 If (entry.Name.EndsWith(".xml")) Then
                     Dim raw As Stream = zFiles.GetInputStream(entry)
-                    Dim relatStream As StreamReader = New StreamReader(raw, True)
+                    Dim entryReader As StreamReader = New StreamReader(raw, True)
 
                     Try
-                        sFileContent = relatStream.ReadToEnd
+                        sFileContent = entryReader.ReadToEnd
 
                     Catch ex As Exception
                     End Try
 
                     Try
-                        relatStream.Close()
+                        entryReader.Close()
                     Catch ex As Exception
 
                     End Try

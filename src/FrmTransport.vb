@@ -131,7 +131,7 @@ Public Class FrmTransport
     End Function
 
     Private Function ReadFromZip() As Integer
-        Dim directoryPath As String
+        Dim sEntryName As String
 
         iTypeVer = 0
         If String.IsNullOrEmpty(sFileFrom) Then
@@ -157,14 +157,14 @@ Public Class FrmTransport
         sPage0 = ""
         For Each item As ZipArchiveEntry In archive.Entries
 
-            directoryPath = item.FullName
+            sEntryName = item.FullName
             ' EndsWith here is case-sensitive, so only ".xml" and ".XML" match. The loop exits on
             ' the first entry whatever its name, so the XML must be the first entry in the
             ' archive.
-            If directoryPath.EndsWith(".xml") Then
+            If sEntryName.EndsWith(".xml") Then
                 sPage0 = New StreamReader(item.Open(), True).ReadToEnd()
                 Exit For
-            ElseIf directoryPath.EndsWith(".XML") Then
+            ElseIf sEntryName.EndsWith(".XML") Then
                 sPage0 = New StreamReader(item.Open(), True).ReadToEnd()
                 Exit For
             Else
@@ -212,23 +212,23 @@ Public Class FrmTransport
 
         sInvType = "电子发票（" & sInvTypeTmp & ")"
         iCheckPnt = 2
-        Dim xmlnode_tssn As XmlNode = xmlinvdoc.SelectSingleNode("EInvoice/TaxSupervisionInfo")
-        sInvNo = xmlnode_tssn("InvoiceNumber").InnerText
-        sKPRQ = xmlnode_tssn("IssueTime").InnerText
+        Dim xmlnodeTaxInfo As XmlNode = xmlinvdoc.SelectSingleNode("EInvoice/TaxSupervisionInfo")
+        sInvNo = xmlnodeTaxInfo("InvoiceNumber").InnerText
+        sKPRQ = xmlnodeTaxInfo("IssueTime").InnerText
         ' Only the first 10 characters, the date part, are kept.
         If sKPRQ.Length > 10 Then sKPRQ = sKPRQ.Substring(0, 10)
         iCheckPnt = 3
-        Dim xmlnode_bnn As XmlNode = xmlinvdoc.SelectSingleNode("EInvoice/EInvoiceData/BuyerInformation")
+        Dim xmlnodeBuyer As XmlNode = xmlinvdoc.SelectSingleNode("EInvoice/EInvoiceData/BuyerInformation")
         Try
-            sTaxID = xmlnode_bnn("BuyerIdNum").InnerText
+            sTaxID = xmlnodeBuyer("BuyerIdNum").InnerText
         Catch ex As Exception
             sTaxID = ""
         End Try
-        sBuyer = xmlnode_bnn("BuyerName").InnerText
+        sBuyer = xmlnodeBuyer("BuyerName").InnerText
 
-        Dim xmlnode_snn As XmlNode = xmlinvdoc.SelectSingleNode("EInvoice/EInvoiceData/SellerInformation")
+        Dim xmlnodeSeller As XmlNode = xmlinvdoc.SelectSingleNode("EInvoice/EInvoiceData/SellerInformation")
         Try
-            sVID = xmlnode_snn("SellerIdNum").InnerText
+            sVID = xmlnodeSeller("SellerIdNum").InnerText
         Catch ex As Exception
             sVID = ""
         End Try
@@ -242,8 +242,8 @@ Public Class FrmTransport
             If CInt(sRegID.Substring(0, 1)) > 6 AndAlso sVID.Length > 8 Then sRegID = sVID.Substring(2, 2)
         End If
 
-        sVendor = xmlnode_snn("SellerName").InnerText
-        sBureau = xmlnode_tssn("TaxBureauName").InnerText
+        sVendor = xmlnodeSeller("SellerName").InnerText
+        sBureau = xmlnodeTaxInfo("TaxBureauName").InnerText
 
         '** 区域编码化整 **
         Select Case sRegID
@@ -259,17 +259,17 @@ Public Class FrmTransport
                 If sBureau.Contains("深圳") Then sRegID = "4403"
         End Select
 
-        Dim xmlnodetmp As XmlNode = xmlinvdoc.SelectSingleNode("EInvoice/EInvoiceData/BasicInformation"), dbAmt As Double = 0, dbTax As Double = 0
+        Dim xmlnodeBasic As XmlNode = xmlinvdoc.SelectSingleNode("EInvoice/EInvoiceData/BasicInformation"), dbAmt As Double = 0, dbTax As Double = 0
         '计算金额是否准确？
-        sAmt = xmlnodetmp("TotalAmWithoutTax").InnerText        '不含税金额
+        sAmt = xmlnodeBasic("TotalAmWithoutTax").InnerText        '不含税金额
         ' Non-numeric amounts leave dbAmt or dbTax at 0. They feed only the QR text; the page
         ' shows the raw strings.
         If IsNumeric(sAmt) Then dbAmt = CDbl(sAmt)
-        sTotTax = xmlnodetmp("TotalTaxAm").InnerText            '合并税额
+        sTotTax = xmlnodeBasic("TotalTaxAm").InnerText            '合并税额
         If IsNumeric(sTotTax) Then dbTax = CDbl(sTotTax)
-        sTotal = xmlnodetmp("TotalTax-includedAmount").InnerText         '价税合计
-        sCapital = xmlnodetmp("TotalTax-includedAmountInChinese").InnerText '价税合计（大写）
-        sKPR = xmlnodetmp("Drawer").InnerText '开票人
+        sTotal = xmlnodeBasic("TotalTax-includedAmount").InnerText         '价税合计
+        sCapital = xmlnodeBasic("TotalTax-includedAmountInChinese").InnerText '价税合计（大写）
+        sKPR = xmlnodeBasic("Drawer").InnerText '开票人
 
         '税率0.09
         Dim xmlnodeTmpList As XmlNodeList = xmlinvdoc.SelectNodes("EInvoice/EInvoiceData/IssuItemInformation")
@@ -288,23 +288,23 @@ Public Class FrmTransport
             End If
         Next
 
-        Dim xmlnodeTmpListTrans As XmlNode = xmlinvdoc.SelectSingleNode("EInvoice/EInvoiceData/SpecificInformation/PassengerTransportation")
+        Dim xmlnodeTrans As XmlNode = xmlinvdoc.SelectSingleNode("EInvoice/EInvoiceData/SpecificInformation/PassengerTransportation")
         station0 = ""
         ' When PassengerTransportation is absent, station0 stays empty and the page prints a blank
         ' passenger row. A missing child stops the Try at that point, and only the fields read
         ' before it are kept.
-        If Not xmlnodeTmpListTrans Is Nothing Then
+        If Not xmlnodeTrans Is Nothing Then
             Try
-                station0 = xmlnodeTmpListTrans.SelectSingleNode("Departure").InnerText
-                station1 = xmlnodeTmpListTrans.SelectSingleNode("Destination").InnerText
-                sTravelDate = xmlnodeTmpListTrans.SelectSingleNode("TravelDate").InnerText
-                sVehicle = xmlnodeTmpListTrans.SelectSingleNode("VehicleType").InnerText
+                station0 = xmlnodeTrans.SelectSingleNode("Departure").InnerText
+                station1 = xmlnodeTrans.SelectSingleNode("Destination").InnerText
+                sTravelDate = xmlnodeTrans.SelectSingleNode("TravelDate").InnerText
+                sVehicle = xmlnodeTrans.SelectSingleNode("VehicleType").InnerText
             Catch ex As Exception
             End Try
             If station0.Length > 2 Then
                 Try
-                    sPassenger = xmlnodeTmpListTrans.SelectSingleNode("Traveler").InnerText
-                    Dim sTmp As String = xmlnodeTmpListTrans.SelectSingleNode("ValidIDNumber").InnerText
+                    sPassenger = xmlnodeTrans.SelectSingleNode("Traveler").InnerText
+                    Dim sTmp As String = xmlnodeTrans.SelectSingleNode("ValidIDNumber").InnerText
                     ' The ID number is masked for display. More than 14 characters keeps the first
                     ' 6, adds eight stars and keeps the rest from index 14, so an 18-character ID
                     ' shows its last 4. 7 to 14 characters keeps the first character, adds four
@@ -361,7 +361,7 @@ Public Class FrmTransport
         '获取内容
         '自定义标签：.\Doc_0\Tags\CustomTag.xml，发票代码，号码，日期，含责任人
 
-        Dim directoryPath As String, iCheckPnt As Integer
+        Dim sEntryName As String, iCheckPnt As Integer
         Dim ItemNode As XmlNode
 
         iTypeVer = 0
@@ -389,17 +389,17 @@ Public Class FrmTransport
         ' below.
         If iSum <> 1 Then
             For Each item As ZipArchiveEntry In archive.Entries
-                directoryPath = item.FullName
+                sEntryName = item.FullName
 
                 ' Package PNGs are classified by aspect ratio. For example, 150×100 (1.5) is the
                 ' stamp and 100×100 is the QR code; other ratios are ignored. The stamp does not
                 ' count toward iCnt.
-                If directoryPath.EndsWith(".png") Then
+                If sEntryName.EndsWith(".png") Then
                     Dim img As Image = New Bitmap(Image.FromStream(item.Open()))
-                    Dim iTmp As Double = img.Width / img.Height
-                    If iTmp > 1.3 And iTmp < 1.7 Then
+                    Dim fScale As Double = img.Width / img.Height
+                    If fScale > 1.3 And fScale < 1.7 Then
                         imgStamp = img
-                    ElseIf iTmp > 0.9 And iTmp < 1.1 Then
+                    ElseIf fScale > 0.9 And fScale < 1.1 Then
                         imgQR = img
                         iWithQR = 1
                         iCnt += 1
@@ -408,10 +408,10 @@ Public Class FrmTransport
                     ' once more than two have been found.
                     If iCnt > 2 Then Exit For
 
-                ElseIf directoryPath.EndsWith("/Content.xml") Then
+                ElseIf sEntryName.EndsWith("/Content.xml") Then
 
                     ' Only the first page's content is read.
-                    If directoryPath.Contains("Pages/Page_0/") Then
+                    If sEntryName.Contains("Pages/Page_0/") Then
                         sPage0 = New StreamReader(item.Open(), True).ReadToEnd()
                         iCnt += 1
                         If iCnt > 2 Then
@@ -420,7 +420,7 @@ Public Class FrmTransport
 
                     End If
 
-                ElseIf directoryPath.EndsWith("Doc_0/Tags/CustomTag.xml") Then
+                ElseIf sEntryName.EndsWith("Doc_0/Tags/CustomTag.xml") Then
                     sCustomTag = New StreamReader(item.Open(), True).ReadToEnd()
                     iCnt += 1
                     If iCnt > 2 Then
