@@ -60,39 +60,27 @@ Public Class DialogMail
     Private Sub Label4_Click(sender As Object, e As EventArgs) Handles Label4.Click
         ' Trim drops the leading space that the designer text puts before the address and the
         ' subject.
-        Dim sTX As String = tColTo.Text.Trim
-
-        My.Computer.Clipboard.SetText(sTX)
+        My.Computer.Clipboard.SetText(tColTo.Text.Trim)
     End Sub
 
     Private Sub Label5_Click(sender As Object, e As EventArgs) Handles Label5.Click
-        Dim sTX As String = TextBox1.Text.Trim
-
-        My.Computer.Clipboard.SetText(sTX)
+        My.Computer.Clipboard.SetText(TextBox1.Text.Trim)
     End Sub
 
     Private Sub Label6_Click(sender As Object, e As EventArgs) Handles Label6.Click
-        Dim sTX As String = RichBody.Text.Trim
-
-        My.Computer.Clipboard.SetText(sTX)
+        My.Computer.Clipboard.SetText(RichBody.Text.Trim)
     End Sub
 
     Private Sub tColTo_Click(sender As Object, e As EventArgs) Handles tColTo.Click
-        Dim sTX As String = tColTo.Text.Trim
-
-        My.Computer.Clipboard.SetText(sTX)
+        My.Computer.Clipboard.SetText(tColTo.Text.Trim)
 
     End Sub
 
     Private Sub TextBox1_Click(sender As Object, e As EventArgs) Handles TextBox1.Click
-        Dim sTX As String = TextBox1.Text.Trim
-
-        My.Computer.Clipboard.SetText(sTX)
+        My.Computer.Clipboard.SetText(TextBox1.Text.Trim)
     End Sub
 
     Private Sub RichBody_Click(sender As Object, e As EventArgs) Handles RichBody.Click
-        Dim sTX As String = RichBody.Text.Trim
-
-        My.Computer.Clipboard.SetText(sTX)
+        My.Computer.Clipboard.SetText(RichBody.Text.Trim)
     End Sub
 End Class

@@ -250,7 +250,7 @@ Public Class DialogRegistry
     End Function
 
     'Inv.Document is for inv and xml file i.e Invoice Document file
-    Private Function Try2OpenWithProgID(ByVal sExt As Object) As Short
+    Private Function Try2OpenWithProgID(ByVal sExt As String) As Short
         ' Adds Inv.Document to the extension's FileExts OpenWithProgids. The key is opened
         ' read-only and reopened writable only when a write is needed. It returns 15, 16, 17 or 18
         ' on writes. It returns 0 on a failed open, and also returns 0 when the value already
@@ -265,7 +265,7 @@ Public Class DialogRegistry
         Key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sSubPath)
         If Key Is Nothing Then
             Try
-                Key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts", True).CreateSubKey(CStr(sExt))
+                Key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts", True).CreateSubKey(sExt)
                 iStep = 16 ' create file ext name under auto open
                 Key.CreateSubKey("OpenWithProgids").SetValue(sDocumentType, binValue, RegistryValueKind.Binary)
                 iStep = 18

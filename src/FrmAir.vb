@@ -141,8 +141,7 @@ Public Class FrmAir
         End If
         ' When iConvert2html is 2, CompileHTML returns 0 and sets iLoaded to -1. iLoaded is then
         ' not set to 1 here, and the form closes itself on its first Activated event.
-        Dim iRet As Short = Process4File()
-        If iRet <> 0 Then
+        If Process4File() <> 0 Then
             iLoaded = 1
         End If
     End Sub
@@ -168,8 +167,7 @@ Public Class FrmAir
     Private Function Process4File() As Short
         dtFlight = MakeMyTable("T1", -1, "Carrier,Flight,Class,CarDate,DepTime,Basis,ExpDate,Allowance", "@", False, True, ",")
         If sFileFrom.EndsWith(".ofd", StringComparison.OrdinalIgnoreCase) = True Then
-            Dim iRet As Integer = AnalyzeFile4OFD()
-            If iRet < 1 Then
+            If AnalyzeFile4OFD() < 1 Then
                 Return 0
             End If
         Else
@@ -179,20 +177,17 @@ Public Class FrmAir
             ' returns 0 for it.
             If sPage0.StartsWith("<?xml version=") = False Then
                 If sFileFrom.EndsWith(".xml", StringComparison.OrdinalIgnoreCase) = False Then
-                    Dim iRet As Integer = ReadFromZip()
-                    If iRet < 1 Then
+                    If ReadFromZip() < 1 Then
                         Return 0
                     End If
                 End If
             End If
-            Dim iRet4XML As Integer = Analyze4XML()
-            If iRet4XML < 1 Then
+            If Analyze4XML() < 1 Then
                 Return 0
             End If
         End If
 
-        Dim iRetHtml As Integer = CompileHTML()
-        If iRetHtml < 1 Then
+        If CompileHTML() < 1 Then
             Return 0
         Else
             Return 1
@@ -216,7 +211,6 @@ Public Class FrmAir
             MsgBox("文件格式不规范，无法正常读取" & vbCrLf & vbCrLf & sFileFrom, vbCritical)
             Return 0
         End If
-        Dim iEntries As Integer = oZip.Entries.Count
         sPage0 = ""
         ' The first .xml or .XML entry whose text contains the air-ticket label ends the search.
         ' If none contains it, sPage0 is left holding the last XML entry read, for Analyze4XML to
@@ -563,8 +557,8 @@ FOut:
                 iID = CInt(myIN.Attributes("ID").Value)
                 Dim myTextCode As Xml.XmlNode = myIN.SelectSingleNode("ofd:TextCode", nMgr1)
                 sShowText = myTextCode.InnerText
-                sBoundary = myIN.Attributes("Boundary").Value.ToString.Trim
-                sX = myTextCode.Attributes("X").Value.ToString.Trim
+                sBoundary = myIN.Attributes("Boundary").Value.Trim
+                sX = myTextCode.Attributes("X").Value.Trim
             Catch ex As Exception
                 iID = 0
             End Try
@@ -622,8 +616,8 @@ NextIN:
         Dim dvForm As DataView = dtEntry.DefaultView
         For Each myForm As Xml.XmlNode In myForms
             Try
-                sBoundary = myForm.Attributes("Boundary").Value.ToString.Trim
-                sField = myForm.Attributes("DataRef").Value.ToString.Trim
+                sBoundary = myForm.Attributes("Boundary").Value.Trim
+                sField = myForm.Attributes("DataRef").Value.Trim
                 ' The DataRef text after the last "/fp:" becomes the field name, so
                 ' ".../fp:InvoiceNo" gives "InvoiceNo". A "/fp:" at position 0 is ignored.
                 Dim iPos As Integer = sField.LastIndexOf("/fp:")
@@ -887,8 +881,7 @@ NextIN:
             dtFlight.Rows.Add(New Object() {1, sCar, sFlight, sClass, sCarDate, sDepTime, sBasis, sExpire, sAllowance})
         Else
             dtFlight2.AcceptChanges()
-            Dim iRet2 As Short = GetSortedFlights(dtFlight2)
-            If iRet2 < 1 Then
+            If GetSortedFlights(dtFlight2) < 1 Then
                 Return 0
             End If
         End If

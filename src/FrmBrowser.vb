@@ -696,8 +696,7 @@ Public Class FrmBrowser
         ' The clipboard text starts with "html4Inv", the invoice number and a colon, followed by
         ' the HTML.
         If iConvert2html = 2 Then
-            Dim s As String = oHTML.ToString
-            My.Computer.Clipboard.SetText("html4Inv " & sInvNo & ":" & s)
+            My.Computer.Clipboard.SetText("html4Inv " & sInvNo & ":" & oHTML.ToString)
             Return 0
         Else
             WebBrowser1.DocumentText = oHTML.ToString

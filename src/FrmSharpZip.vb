@@ -17,7 +17,7 @@ Public Class FrmSharpZip
 
         Dim sFileContent As String = ""
 
-        Dim zFiles As ICSharpCode.SharpZipLib.Zip.ZipFile = New ZipFile(sZipFile)
+        Dim zFiles As New ZipFile(sZipFile)
         Dim entry As ZipEntry
         Dim zipStream As New ZipInputStream(File.OpenRead(sZipFile))
 

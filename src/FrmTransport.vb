@@ -77,11 +77,9 @@ Public Class FrmTransport
                 .AllowWebBrowserDrop = False
             End With
         End If
-        Dim i As Int16 = Process4File()
-
         ' On failure iLoaded stays 0, or -1 in mode 2, and the form stays open with an empty
         ' browser unless Activated closes it.
-        If i <> 0 Then
+        If Process4File() <> 0 Then
             iLoaded = 1
         End If
     End Sub
@@ -151,8 +149,6 @@ Public Class FrmTransport
             MsgBox("文件格式不规范，无法正常读取" & vbCrLf & vbCrLf & sFileFrom, vbCritical)
             Return 0
         End If
-
-        Dim iSum As Integer = archive.Entries.Count
 
         sPage0 = ""
         For Each item As ZipArchiveEntry In archive.Entries
@@ -473,7 +469,7 @@ Public Class FrmTransport
             Try
                 iAttrID = xmlnodetmp.Attributes("ID").Value
                 sShowText = xmlnodetmp.SelectSingleNode("ofd:TextCode", xmlNmsp).InnerText
-                sBdary4X = xmlnodetmp.Attributes("Boundary").Value.ToString.Trim
+                sBdary4X = xmlnodetmp.Attributes("Boundary").Value.Trim
             Catch ex As Exception
                 iAttrID = 0
             End Try

@@ -138,7 +138,7 @@ Module ModUpgrade
         Return s
     End Function
 
-    Public Function FindExistingProcess(ByVal sAppType1 As Object) As Integer
+    Public Function FindExistingProcess(ByVal sAppType1 As String) As Integer
         Dim iReturnPID As Integer
         Dim objProcessAry() As Process = System.Diagnostics.Process.GetProcessesByName(sAppType1)
 
