@@ -145,9 +145,13 @@ Public Class FrmDwn
         Dim bBuf(2560) As Byte
         Dim nRead As Integer = 0
         Dim oUri As New Uri(sUrl)
+        ' A resumed download asks for the rest of the part already written; a new one starts a part.
+        Dim fs As FileStream
+        Dim req As HttpWebRequest = HttpWebRequest.Create(oUri)
+        Dim nPos As Integer = 0
         If iTry > 0 Then
             Dim fi As FileStream = File.OpenRead(tempFile)
-            Dim nPos As Integer = fi.Length
+            nPos = fi.Length
             fi.Close()
             Dim nBytePerStep As Integer = nSize / nStep * 1024 + 1
             iStep = Math.Floor(nPos / nBytePerStep)
@@ -157,79 +161,47 @@ Public Class FrmDwn
                 Application.DoEvents()
             End If
 
-            Dim fs As FileStream = File.OpenWrite(tempFile)
-            Dim req As HttpWebRequest = HttpWebRequest.Create(oUri)
+            fs = File.OpenWrite(tempFile)
             req.AddRange(nPos)
-            Dim response As HttpWebResponse
-            Try
-                response = req.GetResponse()
-            Catch ex As Exception
-                eState = -1
-                fs.Close()
-            End Try
-            If eState < 0 Then
-                Return eState
-            End If
-
-            ' A server that ignores the range sends the whole file, which then replaces the part.
-            If response.StatusCode = HttpStatusCode.PartialContent Then fs.Seek(nPos, SeekOrigin.Current) Else fs.SetLength(0)
-            Try
-                nRead = response.GetResponseStream().Read(bBuf, 0, 2560)
-
-                Do While (nRead > 0)
-                    fs.Write(bBuf, 0, nRead)
-                    nRead = response.GetResponseStream().Read(bBuf, 0, 2560)
-                    iCount += 1
-                    If iCount = nMinStep Then
-                        iProgress += 1
-                        If iProgress < 62 Then ProgressBar1.Value = iProgress
-                        Application.DoEvents()
-                        iCount = 0
-                    End If
-                Loop
-                eState = 1
-            Catch ex As Exception
-                eState = -1
-            Finally
-                fs.Close()
-                response.GetResponseStream().Close()
-            End Try
-
         Else
-            Dim fs As FileStream = File.Create(tempFile)
-            Dim req As HttpWebRequest = HttpWebRequest.Create(oUri)
-            Dim response As HttpWebResponse
-            Try
-                response = req.GetResponse()
-            Catch ex As Exception
-                eState = -1
-                fs.Close()
-            End Try
-            If eState < 0 Then
-                Return eState
-            End If
-            Try
-                nRead = response.GetResponseStream().Read(bBuf, 0, 2560)
-
-                Do While (nRead > 0)
-                    fs.Write(bBuf, 0, nRead)
-                    nRead = response.GetResponseStream().Read(bBuf, 0, 2560)
-                    iCount += 1
-                    If iCount = nMinStep Then
-                        iProgress += 1
-                        If iProgress < 62 Then ProgressBar1.Value = iProgress
-                        Application.DoEvents()
-                        iCount = 0
-                    End If
-                Loop
-                eState = 1
-            Catch ex As Exception
-                eState = -1
-            Finally
-                fs.Close()
-                response.GetResponseStream().Close()
-            End Try
+            fs = File.Create(tempFile)
         End If
+        Dim response As HttpWebResponse
+        Try
+            response = req.GetResponse()
+        Catch ex As Exception
+            eState = -1
+            fs.Close()
+        End Try
+        If eState < 0 Then
+            Return eState
+        End If
+
+        ' A server that ignores the range sends the whole file, which then replaces the part.
+        If iTry > 0 Then
+            If response.StatusCode = HttpStatusCode.PartialContent Then fs.Seek(nPos, SeekOrigin.Current) Else fs.SetLength(0)
+        End If
+        Try
+            nRead = response.GetResponseStream().Read(bBuf, 0, 2560)
+
+            Do While (nRead > 0)
+                fs.Write(bBuf, 0, nRead)
+                nRead = response.GetResponseStream().Read(bBuf, 0, 2560)
+                iCount += 1
+                If iCount = nMinStep Then
+                    iProgress += 1
+                    If iProgress < 62 Then ProgressBar1.Value = iProgress
+                    Application.DoEvents()
+                    iCount = 0
+                End If
+            Loop
+            eState = 1
+        Catch ex As Exception
+            eState = -1
+        Finally
+            fs.Close()
+            response.GetResponseStream().Close()
+        End Try
         If eState > 0 Then
             Dim iPos As Integer = fileName.LastIndexOf("\")
             Dim sTo As String = fileName.Substring(iPos + 1)
